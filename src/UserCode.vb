@@ -512,7 +512,7 @@ Public Module UserCode
                     r = tblPosition.Table.AddNew
                     ' A new mapping row takes the template identify currently shown in
                     ' txtIdentify.
-                    r("_Identify") = e.Form.Controls("txtIdentify").text
+                    r("LMIdentify") = e.Form.Controls("txtIdentify").text
                 Case "btnTableAddMore"
                     ' 5 is the default offered in the input box. Rows are added only if the user
                     ' confirms.
@@ -659,7 +659,7 @@ Public Module UserCode
             fullpath=OO_00oOO.Functions.Execute("getAppPath",{fullpath,1})
 
             ip.SourcePath= fullpath
-            ip.SourceTableName = e.Sender.Value
+            ip.SourceTableName = e.Form.Controls("ComboBox1").Value
             ip.NewTableName=tempTableName
             ip.Format="Excel"
             ip.Import()
@@ -834,5 +834,48 @@ Public Module UserCode
 
     Public Sub cbxValueKeySearchExcelFileIdFilePathTplKeyField_ValueChanged(ByVal e As Foxtable.ControlEventArgs)
         MessageBox.Show(e.Sender.SelectedValue)
+    End Sub
+
+    Public Sub btnDevOpen_Click(ByVal e As Foxtable.ControlEventArgs)
+        OO_00oOO.Forms("Dev").Open()
+    End Sub
+
+    Public Sub LiumaEdit_Shown(ByVal e As Foxtable.FormEventArgs)
+        Dim LiumaIdentify As Integer = OO_00oOO.Vars.Var("LM_Current_Identify")
+        ' 0 opens the editor in create mode, through its own menu item.
+        If LiumaIdentify = 0 Then
+            e.Form.Strips("mnuStripLeft").Items("mnuCreateLiuma").PerformClick()
+            Return
+        End If
+        e.Form.Controls("txtIdentify").text = LiumaIdentify
+        Dim tblPosition As Foxtable.Table
+        tblPosition = e.Form.Controls("tblPosition").Table
+        tblPosition.Filter = "LMIdentify = " & LiumaIdentify
+        If OO_00oOO.Vars.Var("LM_Current_DataSource") <> "" Then
+            Dim btnImport as Foxtable.WinForm.Button
+            btnImport = e.Form.Controls("btnLoadDataFields")
+            btnImport.PerformClick()
+        End If
+    End Sub
+
+    Public Sub CreateReports_Shown(ByVal e As Foxtable.FormEventArgs)
+        Dim Row As DataRow = OO_00oOO.DataTables("Sys_TemplateParameters").Find("_Identify = " & OO_00oOO.Vars.Var("LM_Current_Identify"))
+        Dim tempTableName as string = "TempTables_" & Rand.NextString(12)
+        Dim ip As New Foxtable.Importer
+        ip.SourcePath = OO_00oOO.Functions.Execute("getAppPath",{Row("DataSource"),1})
+        ip.SourceTableName = Row("DataSourceTable")
+        ip.NewTableName = tempTableName
+        ip.Format = "Excel"
+        ip.Import()
+        ' The check column that the check-all box and the invert button work on.
+        Dim dt As DataTable = OO_00oOO.DataTables(tempTableName)
+        OO_00oOO.Vars.Var("Var_CheckText_Cn") = "选择"
+        dt.DataCols.Add("选择", GetType(Boolean))
+        Dim tblData as Foxtable.WinForm.Table
+        tblData = e.Form.Controls("tblData")
+        tblData.Table.DataSource = dt
+        Dim cbxKey as Foxtable.WinForm.ComboBox
+        cbxKey = e.Form.Controls("cbxValueKeySearchExcelFileIdFilePathTplKeyField")
+        cbxKey.ComboList = OO_00oOO.Functions.Execute("getDataSourceFields",{ip.SourcePath,ip.SourceTableName})
     End Sub
 End Module

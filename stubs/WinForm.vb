@@ -1,0 +1,239 @@
+' Stand-in for the host program's forms and controls: a form is built from its element in the
+' project file each time it is opened while closed, with its bindings and event handlers.
+Namespace Foxtable.WinForm
+
+    Public Class Form
+        Private ReadOnly Def As XElement
+        Public Window As System.Windows.Forms.Form
+
+        Public Sub New(ByVal def As XElement)
+            Me.Def = def
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return Def.@Name
+            End Get
+        End Property
+
+        Private Sub Build()
+            If Window IsNot Nothing Then Return
+            Window = New System.Windows.Forms.Form
+            Apply(Window, Def)
+            AddHandler Window.FormClosed, Sub() Window = Nothing
+        End Sub
+
+        ' Modal where the form's Modal is True: it returns when the form is closed.
+        Public Sub Open()
+            Build()
+            If Def.@Modal = "True" Then Window.ShowDialog() Else Window.Show()
+        End Sub
+
+        ' Opens at x, y, kept on the screen.
+        Public Sub Open(ByVal x As Integer, ByVal y As Integer)
+            Build()
+            Dim a = Screen.PrimaryScreen.WorkingArea
+            Window.StartPosition = FormStartPosition.Manual
+            Window.Location = New Point(Math.Max(a.Left, Math.Min(x, a.Right - Window.Width)), Math.Max(a.Top, Math.Min(y, a.Bottom - Window.Height)))
+            Open()
+        End Sub
+
+        Public Sub Show()
+            Build()
+            Window.Show()
+        End Sub
+
+        Public Sub Close()
+            Window.Close()
+        End Sub
+
+        Public Property Text As String
+            Get
+                Return Window.Text
+            End Get
+            Set(ByVal value As String)
+                Window.Text = value
+            End Set
+        End Property
+
+        ' The control of that name at any depth, Nothing when there is none.
+        Public Function Controls(ByVal name As String) As Object
+            Return Window.Controls.Find(name, True).FirstOrDefault()
+        End Function
+
+        Public Function Strips(ByVal name As String) As ToolStrip
+            Return Controls(name)
+        End Function
+
+        ' Attributes: Binding binds, an event's name hooks that handler, any other sets a property.
+        ' Children go into the control (a split container's panels, a strip's items) in order.
+        Private Sub Apply(ByVal c As Object, ByVal e As XElement)
+            For Each a In e.Attributes
+                Dim n = a.Name.LocalName
+                Dim ev = c.GetType().GetEvent(n), p = c.GetType().GetProperty(n)
+                If n = "Binding" AndAlso TypeOf c Is Table Then
+                    c.Table = OO_00oOO.Tables(a.Value)
+                ElseIf n = "Binding" Then
+                    Dim b = a.Value.Split("."c)
+                    c.DataBindings.Add("Text", OO_00oOO.Tables(b(0)).Binding, b(1), False, DataSourceUpdateMode.OnPropertyChanged)
+                ElseIf ev IsNot Nothing Then
+                    ev.AddEventHandler(c, [Delegate].CreateDelegate(ev.EventHandlerType, New Hook(OO_00oOO.Code(a.Value), Me), GetType(Hook).GetMethod("Fire")))
+                ElseIf p IsNot Nothing AndAlso p.CanWrite Then
+                    p.SetValue(c, TypeDescriptor.GetConverter(p.PropertyType).ConvertFromInvariantString(a.Value))
+                End If
+            Next
+            Dim i = 0
+            For Each x In e.Elements
+                Dim n = x.Name.LocalName
+                Dim child = Activator.CreateInstance(If(GetType(Form).Assembly.GetType("Foxtable.WinForm." & n), GetType(Control).Assembly.GetType("System.Windows.Forms." & n)))
+                Apply(child, x)
+                If TypeOf c Is ToolStrip Then
+                    c.Items.Add(child)
+                ElseIf TypeOf c Is SplitContainer Then
+                    c.Controls(i).Controls.Add(child)
+                Else
+                    c.Controls.Add(child)
+                End If
+                i += 1
+            Next
+        End Sub
+    End Class
+
+    ' Runs a handler of the program for an event; an error is printed and shown in the status bar.
+    Friend Class Hook
+        Private ReadOnly Method As MethodInfo, Form As Form
+        Public Sub New(ByVal method As MethodInfo, ByVal form As Form)
+            Me.Method = method
+            Me.Form = form
+        End Sub
+        Public Sub Fire(ByVal sender As Object, ByVal e As EventArgs)
+            Try
+                Method.Invoke(Nothing, {Activator.CreateInstance(Method.GetParameters()(0).ParameterType, sender, Form)})
+            Catch ex As Exception
+                Console.Error.WriteLine(If(ex.InnerException, ex))
+                RibbonMenu.StatusBar.Message1 = If(ex.InnerException, ex).Message
+            End Try
+        End Sub
+    End Class
+
+    Public Class TextBox
+        Inherits System.Windows.Forms.TextBox
+        ' Raised when an edited value is committed: on leaving the box, or when Value is set.
+        Public Event ValueChanged As EventHandler
+        Private Entered As String
+        Public Property Value As String
+            Get
+                Return Text
+            End Get
+            Set(ByVal value As String)
+                Text = value
+                RaiseEvent ValueChanged(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Protected Overrides Sub OnEnter(ByVal e As EventArgs)
+            MyBase.OnEnter(e)
+            Entered = Text
+        End Sub
+        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
+            MyBase.OnLeave(e)
+            If Text <> Entered Then RaiseEvent ValueChanged(Me, e)
+        End Sub
+    End Class
+
+    Public Class ComboBox
+        Inherits System.Windows.Forms.ComboBox
+        Public Event ValueChanged As EventHandler
+        ' "a|b|c": the items offered.
+        Public WriteOnly Property ComboList As String
+            Set(ByVal value As String)
+                Items.Clear()
+                Items.AddRange(value.Split("|"c))
+            End Set
+        End Property
+        Public Property Value As String
+            Get
+                Return Text
+            End Get
+            Set(ByVal value As String)
+                Text = value
+            End Set
+        End Property
+        ' The chosen item.
+        Public Shadows ReadOnly Property SelectedValue As Object
+            Get
+                Return SelectedItem
+            End Get
+        End Property
+        Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
+            MyBase.OnSelectedIndexChanged(e)
+            RaiseEvent ValueChanged(Me, e)
+        End Sub
+    End Class
+
+    Public Class CheckBox
+        Inherits System.Windows.Forms.CheckBox
+        Public Event ValueChanged As EventHandler
+        Protected Overrides Sub OnCheckedChanged(ByVal e As EventArgs)
+            MyBase.OnCheckedChanged(e)
+            RaiseEvent ValueChanged(Me, e)
+        End Sub
+    End Class
+
+    Public Class TabControl
+        Inherits System.Windows.Forms.TabControl
+        ' False hides the tab headers; pages then change through SelectedIndex alone.
+        Public Property ShowTabs As Boolean
+            Get
+                Return SizeMode <> TabSizeMode.Fixed
+            End Get
+            Set(ByVal value As Boolean)
+                Appearance = If(value, TabAppearance.Normal, TabAppearance.FlatButtons)
+                ItemSize = If(value, New Size(60, 20), New Size(0, 1))
+                SizeMode = If(value, TabSizeMode.Normal, TabSizeMode.Fixed)
+            End Set
+        End Property
+    End Class
+
+    ' A grid that shows a table's view.
+    Public Class Table
+        Inherits DataGridView
+        Private View As Foxtable.Table
+        Public Sub New()
+            AddHandler DataError, Sub(s, e) e.ThrowException = False
+            Table = New Foxtable.Table(Nothing)
+        End Sub
+        Public Property Table As Foxtable.Table
+            Get
+                Return View
+            End Get
+            Set(ByVal value As Foxtable.Table)
+                View = value
+                value.Grids.Add(Me)
+                DataSource = value.Binding
+            End Set
+        End Property
+        ' Columns with a combo list become drop-down columns offering its values.
+        Friend Sub ShowCombos()
+            For Each kv In View.Combos
+                Dim old = Columns(kv.Key)
+                If old Is Nothing Then Continue For
+                Dim c = TryCast(old, DataGridViewComboBoxColumn)
+                If c Is Nothing Then
+                    c = New DataGridViewComboBoxColumn With {.Name = old.Name, .DataPropertyName = old.DataPropertyName, .HeaderText = old.HeaderText}
+                    Columns.Insert(old.Index, c)
+                    Columns.Remove(old)
+                End If
+                c.Items.Clear()
+                c.Items.AddRange(kv.Value.Split("|"c))
+            Next
+        End Sub
+    End Class
+
+    Public Class Button
+        Inherits System.Windows.Forms.Button
+    End Class
+
+    Public Class Panel
+        Inherits System.Windows.Forms.Panel
+    End Class
+End Namespace
