@@ -42,7 +42,7 @@ Namespace Foxtable
                 Forms.Add(New WinForm.Form(f))
             Next
             Window = New System.Windows.Forms.Form With {.Text = Path.GetFileNameWithoutExtension(projectFile), .Width = 900, .Height = 600}
-            Grid = New DataGridView With {.Dock = DockStyle.Fill}
+            Grid = New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
             Caption = New Label With {.Dock = DockStyle.Top}
             QAT = New ToolStrip
             QAT.Items.Add("QAT")

@@ -90,7 +90,7 @@ Namespace Foxtable.WinForm
                 If TypeOf c Is ToolStrip Then
                     c.Items.Add(child)
                 ElseIf TypeOf c Is SplitContainer Then
-                    c.Controls(i).Controls.Add(child)
+                    CallByName(c, "Panel" & (i + 1), CallType.Get).Controls.Add(child)
                 Else
                     c.Controls.Add(child)
                 End If
@@ -200,6 +200,7 @@ Namespace Foxtable.WinForm
         Private View As Foxtable.Table
         Public Sub New()
             AddHandler DataError, Sub(s, e) e.ThrowException = False
+            AllowUserToAddRows = False
             Table = New Foxtable.Table(Nothing)
         End Sub
         Public Property Table As Foxtable.Table

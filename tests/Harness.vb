@@ -2,23 +2,108 @@
 Public Class Harness
     Implements IDisposable
 
-    Protected Folder As String = Path.Combine(Path.GetTempPath(), "liuma-" & Guid.NewGuid().ToString("N"))
+    Protected Folder As String = Path.Combine(Path.GetTempPath(), "liuma-" & Guid.NewGuid().ToString("N")) & "/"
+    Private ReadOnly Steps As New Queue(Of Object)
+    Private ReadOnly Ticker As New Timer With {.Interval = 50}
+    Private Handled As Form
+
+    Public Sub New()
+        Directory.CreateDirectory(Folder & "bin")
+        File.Copy(Path.GetDirectoryName(GetType(UserCode).Assembly.Location) & "/Liuma.xml", Folder & "Liuma.xml")
+        ' The system's opener, which notes what it was asked to open.
+        File.WriteAllText(Folder & "bin/xdg-open", "#!/bin/sh" & vbLf & "echo ""$1"" >> " & Folder & "opened" & vbLf)
+        Shell("chmod +x " & Folder & "bin/xdg-open", AppWinStyle.Hide, True)
+        Environment.SetEnvironmentVariable("PATH", Folder & "bin:" & Environment.GetEnvironmentVariable("PATH"))
+        AddHandler Ticker.Tick, AddressOf Tick
+    End Sub
 
     ' Opens the project as the start does: the host window, then LiumaMain.
     Protected Function Start() As Foxtable.WinForm.Form
-        Directory.CreateDirectory(Folder)
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(UserCode).Assembly.Location), "Liuma.xml"), Path.Combine(Folder, "Liuma.xml"))
-        OO_00oOO.Open(Path.Combine(Folder, "Liuma.xml"), GetType(UserCode).Assembly)
+        OO_00oOO.Open(Folder & "Liuma.xml", GetType(UserCode).Assembly)
         OO_00oOO.Window.Show()
-        OO_00oOO.Forms("LiumaMain").Show()
+        Return Show("LiumaMain")
+    End Function
+
+    Protected Function Show(ByVal name As String) As Foxtable.WinForm.Form
+        OO_00oOO.Forms(name).Show()
         Application.DoEvents()
-        Return OO_00oOO.Forms("LiumaMain")
+        Return OO_00oOO.Forms(name)
+    End Function
+
+    Protected Sub Click(ByVal form As Foxtable.WinForm.Form, ByVal name As String, Optional ByVal strip As String = "mnuStripLeft")
+        If form.Controls(name) Is Nothing Then form.Strips(strip).Items(name).PerformClick() Else form.Controls(name).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ' Raises an event that has no PerformClick (a label's click, a hover) through its On method.
+    Protected Sub Raise(ByVal c As Control, ByVal method As String)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    ' Answers the next dialogs in order: "Button" or "Button|typed text" clicks that button of the
+    ' dialog (after typing into its box); an Action(Of Form) gets the dialog.
+    Protected Sub Answer(ByVal ParamArray answers() As Object)
+        For Each a In answers
+            Steps.Enqueue(a)
+        Next
+        Ticker.Start()
+    End Sub
+
+    Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim f = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso x IsNot Handled)
+        If f Is Nothing OrElse Steps.Count = 0 Then Return
+        Handled = f
+        Dim a = Steps.Dequeue()
+        If TypeOf a Is Action(Of Form) Then
+            a.Invoke(f)
+            Return
+        End If
+        Dim s = a.Split("|"c)
+        If s.Length > 1 Then f.Controls.Cast(Of Control).First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown)).Text = s(1)
+        f.Controls.OfType(Of Button).First(Function(b) b.Text = s(0)).PerformClick()
+    End Sub
+
+    ' What the system's opener was asked to open.
+    Protected Function Opened() As String
+        Return If(File.Exists(Folder & "opened"), File.ReadAllText(Folder & "opened"), "")
+    End Function
+
+    ' A data source: sheet A, then sheet B with the columns 姓名 and 金额 and two rows.
+    Protected Function DataBook() As String
+        Dim Book As New Foxtable.XLS.Book()
+        Book.NewSheet("A")(0, 0) = "x"
+        Dim B = Book.NewSheet("B")
+        For Each r In {"姓名|金额", "张三|10", "李四|20"}.Select(Function(t, i) New With {.i = i, .v = t.Split("|"c)})
+            B(r.i, 0) = r.v(0)
+            B(r.i, 1) = r.v(1)
+        Next
+        Book.Save(Folder & "data.xls")
+        Return Folder & "data.xls"
+    End Function
+
+    ' A saved template on that data source, with two positions; returns its identify.
+    Protected Function Template(ByVal name As String) As Integer
+        DataBook()
+        Dim t = OO_00oOO.DataTables("Sys_TemplateParameters").AddNew()
+        t("LMName") = name
+        t("DataSource") = ".\data.xls"
+        t("DataSourceTable") = "B"
+        OO_00oOO.DataTables("Sys_TemplateParameters").Save()
+        For Each f In {"姓名", "金额"}
+            Dim p = OO_00oOO.DataTables("Sys_CellPosition").AddNew()
+            p("LMIdentify") = t("_Identify")
+            p("FieldName") = f
+        Next
+        OO_00oOO.DataTables("Sys_CellPosition").Save()
+        Return t("_Identify")
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Ticker.Dispose()
         For Each f In Application.OpenForms.Cast(Of Form).ToList()
             f.Dispose()
         Next
         Directory.Delete(Folder, True)
+        Assert.Empty(Steps)
     End Sub
 End Class
