@@ -65,6 +65,7 @@ Public Class Harness
 
     ' What the system's opener was asked to open.
     Protected Function Opened() As String
+        Threading.Thread.Sleep(500)
         Return If(File.Exists(Folder & "opened"), File.ReadAllText(Folder & "opened"), "")
     End Function
 
