@@ -3,11 +3,11 @@
 Namespace Foxtable
 
     Public Class DataTable
-        Public ReadOnly Inner As New System.Data.DataTable
-        Public ReadOnly Table As Table
+        Public ReadOnly Inner As New System.Data.DataTable, DataCols As System.Data.DataColumnCollection = Inner.Columns
+        Public ReadOnly Table As Table, DataRows As DataTable = Me
         Private ReadOnly Def As XElement
 
-        ' def: the project file's element, with its Columns ("Name[:Type],...") and Rows.
+        ' def: Columns="Name[:Type],..." and Row elements.
         Public Sub New(ByVal name As String, ByVal def As XElement)
             Inner.TableName = name
             Me.Def = def
@@ -26,18 +26,6 @@ Namespace Foxtable
         Public ReadOnly Property Name As String
             Get
                 Return Inner.TableName
-            End Get
-        End Property
-
-        Public ReadOnly Property DataCols As System.Data.DataColumnCollection
-            Get
-                Return Inner.Columns
-            End Get
-        End Property
-
-        Public ReadOnly Property DataRows As DataRowCollection
-            Get
-                Return New DataRowCollection(Me)
             End Get
         End Property
 
@@ -78,7 +66,6 @@ Namespace Foxtable
             saved.WriteXml(Store, System.Data.XmlWriteMode.WriteSchema)
         End Sub
 
-        ' The index-th row that fits the filter in the given order, Nothing when there is none.
         Public Function Find(ByVal filter As String, Optional ByVal sort As String = "", Optional ByVal index As Integer = 0) As DataRow
             Dim rows = Inner.Select(filter, sort)
             Return If(index < rows.Length, New DataRow(rows(index)), Nothing)
@@ -88,23 +75,17 @@ Namespace Foxtable
             Return Inner.Select(filter).Select(Function(r) New DataRow(r)).ToList()
         End Function
 
+        ' DataRows.Clear(True) empties the table and its store.
+        Public Sub Clear(ByVal store As Boolean)
+            Inner.Rows.Clear()
+            If store Then Save()
+        End Sub
+
         Public Function AddNew() As DataRow
             Dim r = Inner.NewRow()
             Inner.Rows.Add(r)
             Return New DataRow(r)
         End Function
-    End Class
-
-    Public Class DataRowCollection
-        Private ReadOnly Owner As DataTable
-        Public Sub New(ByVal owner As DataTable)
-            Me.Owner = owner
-        End Sub
-        ' Empties the table, and its store too when store is True.
-        Public Sub Clear(ByVal store As Boolean)
-            Owner.Inner.Rows.Clear()
-            If store Then Owner.Save()
-        End Sub
     End Class
 
     Public Class DataRow
@@ -118,10 +99,13 @@ Namespace Foxtable
                 Return If(IsDBNull(Inner(col)), Nothing, Inner(col))
             End Get
             Set(ByVal value As Object)
+                Inner.EndEdit()
                 Inner(col) = If(value, DBNull.Value)
+                For Each t In OO_00oOO.Tables.Where(Function(x) x.DataTable.Inner Is Inner.Table)
+                    t.Binding.ResetBindings(False)
+                Next
             End Set
         End Property
-        ' Stores this row's changes alone.
         Public Sub Save()
             Inner.AcceptChanges()
             OO_00oOO.DataTables(Inner.Table.TableName).Write()
@@ -131,7 +115,6 @@ Namespace Foxtable
         End Sub
     End Class
 
-    ' A row as a table's view shows it.
     Public Class Row
         Inherits DataRow
         Private ReadOnly Owner As Table
@@ -139,7 +122,6 @@ Namespace Foxtable
             MyBase.New(inner)
             Me.Owner = owner
         End Sub
-        ' Adds a copy of this row after the last one.
         Public Function Clone() As Row
             Dim r = Inner.Table.NewRow()
             For Each c As DataColumn In Inner.Table.Columns
@@ -154,7 +136,8 @@ Namespace Foxtable
         Public ReadOnly Binding As New BindingSource
         Friend ReadOnly Grids As New List(Of WinForm.Table)
         Friend ReadOnly Combos As New Dictionary(Of String, String)
-        Private Data As DataTable, FilterText As String = "", Shown As List(Of Object)
+        Public DataTable As DataTable
+        Private FilterText As String = "", Shown As List(Of Object)
 
         Public Sub New(ByVal data As DataTable)
             If data IsNot Nothing Then DataSource = data
@@ -162,23 +145,17 @@ Namespace Foxtable
 
         Public Property DataSource As DataTable
             Get
-                Return Data
+                Return DataTable
             End Get
             Set(ByVal value As DataTable)
-                Data = value
+                DataTable = value
                 Binding.DataSource = value.Inner
             End Set
         End Property
 
-        Public ReadOnly Property DataTable As DataTable
-            Get
-                Return Data
-            End Get
-        End Property
-
         Public ReadOnly Property Name As String
             Get
-                Return Data.Name
+                Return DataTable.Name
             End Get
         End Property
 
@@ -189,7 +166,7 @@ Namespace Foxtable
             End Get
             Set(ByVal value As String)
                 FilterText = value
-                Shown = Data.Inner.Select(value).Select(Function(r) r("_Identify")).ToList()
+                Shown = DataTable.Inner.Select(value).Select(Function(r) r("_Identify")).ToList()
                 Show()
             End Set
         End Property
@@ -222,18 +199,17 @@ Namespace Foxtable
         Public Function AddNew(Optional ByVal count As Integer = 1) As Row
             Dim r As Row = Nothing
             For i = 1 To count
-                r = Add(Data.Inner.NewRow(), -1)
+                r = Add(DataTable.Inner.NewRow(), -1)
             Next
             Return r
         End Function
 
-        ' Adds a new row before the current one.
         Public Sub InsertNew()
-            Add(Data.Inner.NewRow(), If(Current Is Nothing, 0, Data.Inner.Rows.IndexOf(Current.Inner)))
+            Add(DataTable.Inner.NewRow(), If(Current Is Nothing, 0, DataTable.Inner.Rows.IndexOf(Current.Inner)))
         End Sub
 
         Friend Function Add(ByVal r As System.Data.DataRow, ByVal index As Integer) As Row
-            If index < 0 Then Data.Inner.Rows.Add(r) Else Data.Inner.Rows.InsertAt(r, index)
+            If index < 0 Then DataTable.Inner.Rows.Add(r) Else DataTable.Inner.Rows.InsertAt(r, index)
             If Shown IsNot Nothing Then Shown.Add(r("_Identify")) : Show()
             Binding.Position = Rows.FindIndex(Function(x) x.Inner Is r)
             Return New Row(r, Me)
@@ -267,7 +243,6 @@ Namespace Foxtable
             Me.Owner = owner
             Me.Name = name
         End Sub
-        ' "a|b|c": the values that the column's cells offer.
         Public Property ComboList As String
             Get
                 Return Owner.Combos(Name)
@@ -281,7 +256,6 @@ Namespace Foxtable
         End Property
     End Class
 
-    ' Imports an Excel sheet as a new table: its first row names the columns.
     Public Class Importer
         Public SourcePath, SourceTableName, NewTableName, Format As String
         Public Sub Import()
@@ -304,7 +278,6 @@ End Namespace
 
 Namespace Foxtable.XLS
 
-    ' An Excel book (.xls or .xlsx) read and written with NPOI.
     Public Class Book
         Private ReadOnly Wb As IWorkbook
         Public ReadOnly Sheets As New Named(Of Sheet)
@@ -333,26 +306,21 @@ Namespace Foxtable.XLS
 
     Public Class Sheet
         Private ReadOnly S As ISheet
+        Public ReadOnly Name As String
         Public Sub New(ByVal s As ISheet)
             Me.S = s
+            Name = s.SheetName
         End Sub
-        Public ReadOnly Property Name As String
-            Get
-                Return S.SheetName
-            End Get
-        End Property
         Public ReadOnly Property RowCount As Integer
             Get
                 Return S.LastRowNum + 1
             End Get
         End Property
-        ' The number of cells in the first row.
         Public ReadOnly Property ColCount As Integer
             Get
                 Return Math.Max(0, If(S.GetRow(0)?.LastCellNum, 0))
             End Get
         End Property
-        ' A cell's text, as the sheet shows it.
         Default Public Property Item(ByVal row As Integer, ByVal col As Integer) As String
             Get
                 Dim c = S.GetRow(row)?.GetCell(col)

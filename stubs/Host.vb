@@ -2,12 +2,8 @@
 ' bar, commands and helpers, with only the members that the program calls.
 Namespace Foxtable
 
-    ' A list of named things, reached by index or by name.
     Public Class Named(Of T)
         Inherits KeyedCollection(Of String, T)
-        Public Sub New()
-            MyBase.New(StringComparer.OrdinalIgnoreCase)
-        End Sub
         Protected Overrides Function GetKeyForItem(ByVal item As T) As String
             Return CObj(item).Name
         End Function
@@ -22,8 +18,7 @@ Namespace Foxtable
         Friend Shared Caption As Label, Grid As DataGridView, Status As ToolStripStatusLabel
         Friend Shared Code As Dictionary(Of String, MethodInfo)
 
-        ' Reads the project file: its tables (from the store where saved) and its forms. Handlers
-        ' and global functions are the Public Shared members of codeAssembly.
+        ' Handlers and global functions are the Public Shared members of codeAssembly.
         Public Shared Sub Open(ByVal projectFile As String, ByVal codeAssembly As Assembly)
             Dim project = XElement.Load(projectFile)
             ProjectPath = Path.GetDirectoryName(Path.GetFullPath(projectFile)) & Path.DirectorySeparatorChar
@@ -58,7 +53,6 @@ Namespace Foxtable
             Tables.Add(d.Table)
         End Sub
 
-        ' The table shown in the host window's grid, with its name as the caption.
         Public Shared Property MainTable As Table
             Get
                 Return CurrentTable
@@ -102,7 +96,6 @@ Namespace Foxtable
         End Class
 
         Public Class Functions
-            ' Calls the program's global function with the arguments as one array.
             Public Shared Function Execute(ByVal name As String, ByVal ParamArray Args() As Object) As Object
                 Try
                     Return Code(name).Invoke(Nothing, New Object() {Args})
@@ -133,10 +126,9 @@ Namespace Foxtable
     End Class
 
     Public Class Rand
-        Private Shared ReadOnly R As New Random
+        ' Up to 32 random letters and digits.
         Public Shared Function NextString(ByVal length As Integer) As String
-            Const Chars = "abcdefghijklmnopqrstuvwxyz0123456789"
-            Return New String(Enumerable.Range(0, length).Select(Function(i) Chars(R.Next(Chars.Length))).ToArray())
+            Return Guid.NewGuid().ToString("N").Substring(0, length)
         End Function
     End Class
 
@@ -148,7 +140,6 @@ Namespace Foxtable
         End Sub
     End Class
 
-    ' Connection strings by name, opened through OLE DB.
     Public Class Connections
         Inherits Dictionary(Of String, String)
         Public Function Contains(ByVal name As String) As Boolean
@@ -175,6 +166,8 @@ Namespace Foxtable
     Public Class Connection
         Public ConnectionString As String
         Public Function GetTableNames() As List(Of String)
+            ' Mono has no OLE DB: a connection made there ends the process when it is finalized.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then Throw New PlatformNotSupportedException("OLE DB")
             Using c As New OleDb.OleDbConnection(ConnectionString)
                 c.Open()
                 Return c.GetSchema("Tables").Rows.Cast(Of System.Data.DataRow).Select(Function(r) CStr(r("TABLE_NAME"))).ToList()
@@ -183,25 +176,15 @@ Namespace Foxtable
     End Class
 
     Public Class ControlEventArgs
-        Public ReadOnly Sender As Object, Form As WinForm.Form
-        Public Sub New(ByVal sender As Object, ByVal form As WinForm.Form)
-            Me.Sender = sender
-            Me.Form = form
-        End Sub
+        Public Sender As Object, Form As WinForm.Form
     End Class
 
     Public Class FormEventArgs
         Inherits ControlEventArgs
-        Public Sub New(ByVal sender As Object, ByVal form As WinForm.Form)
-            MyBase.New(sender, form)
-        End Sub
     End Class
 
     Public Class StripItemEventArgs
         Inherits ControlEventArgs
-        Public Sub New(ByVal sender As Object, ByVal form As WinForm.Form)
-            MyBase.New(sender, form)
-        End Sub
         Public ReadOnly Property StripItem As ToolStripItem
             Get
                 Return Sender
@@ -209,7 +192,6 @@ Namespace Foxtable
         End Property
     End Class
 
-    ' The host's own tools, each in a plain window of its own.
     Public Class Syscmd
         Private Shared Sub ShowTool(ByVal title As String, ByVal c As Control)
             Dim f As New System.Windows.Forms.Form With {.Text = title}

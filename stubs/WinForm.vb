@@ -23,13 +23,11 @@ Namespace Foxtable.WinForm
             AddHandler Window.FormClosed, Sub() Window = Nothing
         End Sub
 
-        ' Modal where the form's Modal is True: it returns when the form is closed.
         Public Sub Open()
             Build()
             If Def.@Modal = "True" Then Window.ShowDialog() Else Window.Show()
         End Sub
 
-        ' Opens at x, y, kept on the screen.
         Public Sub Open(ByVal x As Integer, ByVal y As Integer)
             Build()
             Dim a = Screen.PrimaryScreen.WorkingArea
@@ -56,7 +54,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        ' The control of that name at any depth, Nothing when there is none.
         Public Function Controls(ByVal name As String) As Object
             Return Window.Controls.Find(name, True).FirstOrDefault()
         End Function
@@ -74,8 +71,10 @@ Namespace Foxtable.WinForm
                 If n = "Binding" AndAlso TypeOf c Is Table Then
                     c.Table = OO_00oOO.Tables(a.Value)
                 ElseIf n = "Binding" Then
-                    Dim b = a.Value.Split("."c)
-                    c.DataBindings.Add("Text", OO_00oOO.Tables(b(0)).Binding, b(1), False, DataSourceUpdateMode.OnPropertyChanged)
+                    ' The box shows the current row's value; an edit is written to the row at once.
+                    Dim b = a.Value.Split("."c), t = OO_00oOO.Tables(b(0))
+                    c.DataBindings.Add("Text", t.Binding, b(1), False, DataSourceUpdateMode.Never)
+                    AddHandler CType(c, Control).TextChanged, Sub(s, x) If t.Current IsNot Nothing AndAlso t.Current(b(1)) & "" <> s.Text Then t.Current(b(1)) = s.Text
                 ElseIf ev IsNot Nothing Then
                     ev.AddEventHandler(c, [Delegate].CreateDelegate(ev.EventHandlerType, New Hook(OO_00oOO.Code(a.Value), Me), GetType(Hook).GetMethod("Fire")))
                 ElseIf p IsNot Nothing AndAlso p.CanWrite Then
@@ -86,6 +85,7 @@ Namespace Foxtable.WinForm
             For Each x In e.Elements
                 Dim n = x.Name.LocalName
                 Dim child = Activator.CreateInstance(If(GetType(Form).Assembly.GetType("Foxtable.WinForm." & n), GetType(Control).Assembly.GetType("System.Windows.Forms." & n)))
+                If TypeOf child Is ButtonBase Then child.AutoSize = True
                 Apply(child, x)
                 If TypeOf c Is ToolStrip Then
                     c.Items.Add(child)
@@ -108,7 +108,10 @@ Namespace Foxtable.WinForm
         End Sub
         Public Sub Fire(ByVal sender As Object, ByVal e As EventArgs)
             Try
-                Method.Invoke(Nothing, {Activator.CreateInstance(Method.GetParameters()(0).ParameterType, sender, Form)})
+                Dim a As ControlEventArgs = Activator.CreateInstance(Method.GetParameters()(0).ParameterType)
+                a.Sender = sender
+                a.Form = Form
+                Method.Invoke(Nothing, {a})
             Catch ex As Exception
                 Console.Error.WriteLine(If(ex.InnerException, ex))
                 RibbonMenu.StatusBar.Message1 = If(ex.InnerException, ex).Message
@@ -143,22 +146,17 @@ Namespace Foxtable.WinForm
     Public Class ComboBox
         Inherits System.Windows.Forms.ComboBox
         Public Event ValueChanged As EventHandler
-        ' "a|b|c": the items offered.
         Public WriteOnly Property ComboList As String
             Set(ByVal value As String)
                 Items.Clear()
                 Items.AddRange(value.Split("|"c))
             End Set
         End Property
-        Public Property Value As String
+        Public ReadOnly Property Value As String
             Get
                 Return Text
             End Get
-            Set(ByVal value As String)
-                Text = value
-            End Set
         End Property
-        ' The chosen item.
         Public Shadows ReadOnly Property SelectedValue As Object
             Get
                 Return SelectedItem
@@ -194,7 +192,6 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    ' A grid that shows a table's view.
     Public Class Table
         Inherits DataGridView
         Private View As Foxtable.Table
@@ -213,7 +210,6 @@ Namespace Foxtable.WinForm
                 DataSource = value.Binding
             End Set
         End Property
-        ' Columns with a combo list become drop-down columns offering its values.
         Friend Sub ShowCombos()
             For Each kv In View.Combos
                 Dim old = Columns(kv.Key)

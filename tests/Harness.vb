@@ -5,7 +5,7 @@ Public Class Harness
     Protected Folder As String = Path.Combine(Path.GetTempPath(), "liuma-" & Guid.NewGuid().ToString("N")) & "/"
     Private ReadOnly Steps As New Queue(Of Object)
     Private ReadOnly Ticker As New Timer With {.Interval = 50}
-    Private Handled As Form
+    Private Handled As Form, Failed As Exception
 
     Public Sub New()
         Directory.CreateDirectory(Folder & "bin")
@@ -54,8 +54,16 @@ Public Class Harness
         If f Is Nothing OrElse Steps.Count = 0 Then Return
         Handled = f
         Dim a = Steps.Dequeue()
+        ' Posted, so that a dialog that the action opens gets this timer's ticks.
         If TypeOf a Is Action(Of Form) Then
-            a.Invoke(f)
+            f.BeginInvoke(New Action(Sub()
+                                         Try
+                                             a.Invoke(f)
+                                         Catch ex As Exception
+                                             Failed = ex
+                                             f.Close()
+                                         End Try
+                                     End Sub))
             Return
         End If
         Dim s = a.Split("|"c)
@@ -70,17 +78,16 @@ Public Class Harness
     End Function
 
     ' A data source: sheet A, then sheet B with the columns 姓名 and 金额 and two rows.
-    Protected Function DataBook() As String
+    Protected Sub DataBook()
         Dim Book As New Foxtable.XLS.Book()
         Book.NewSheet("A")(0, 0) = "x"
         Dim B = Book.NewSheet("B")
-        For Each r In {"姓名|金额", "张三|10", "李四|20"}.Select(Function(t, i) New With {.i = i, .v = t.Split("|"c)})
-            B(r.i, 0) = r.v(0)
-            B(r.i, 1) = r.v(1)
-        Next
+        B(0, 0) = "姓名"
+        B(0, 1) = "金额"
+        B(1, 0) = "张三"
+        B(2, 0) = "李四"
         Book.Save(Folder & "data.xls")
-        Return Folder & "data.xls"
-    End Function
+    End Sub
 
     ' A saved template on that data source, with two positions; returns its identify.
     Protected Function Template(ByVal name As String) As Integer
@@ -99,6 +106,15 @@ Public Class Harness
         Return t("_Identify")
     End Function
 
+    ' The report wizard on a saved template chosen in the main list.
+    Protected Function Reports() As Foxtable.WinForm.Form
+        Dim Main = Start()
+        Template("甲")
+        Click(Main, "mnuEditLiuma")
+        Click(Main, "mnuReport")
+        Return OO_00oOO.Forms("CreateReports")
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Ticker.Dispose()
         For Each f In Application.OpenForms.Cast(Of Form).ToList()
@@ -106,5 +122,6 @@ Public Class Harness
         Next
         Directory.Delete(Folder, True)
         Assert.Empty(Steps)
+        Assert.Null(Failed)
     End Sub
 End Class

@@ -25,10 +25,6 @@ Public Class Jobs
         Dim Id = OO_00oOO.DataTables("Sys_TemplateParameters").Find("LMName = '月报'")("_Identify")
         Assert.Equal("姓名", OO_00oOO.DataTables("Sys_CellPosition").Find("LMIdentify = " & Id)("FieldName"))
     End Sub
-End Class
-
-Public Class Jobs2
-    Inherits Harness
 
     <Fact>
     Public Sub Job03_EditShowsTheChosenTemplateWithOnlyItsPositions()
@@ -161,5 +157,179 @@ Public Class Jobs2
         Start()
         Assert.Equal("250", OO_00oOO.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_center'")("pa_value"))
         Assert.Equal("90", OO_00oOO.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_left'")("pa_value"))
+    End Sub
+
+    <Fact>
+    Public Sub Job12_DeveloperToolsAndHostCommands()
+        Dim Main = Start()
+        Template("甲")
+        Click(Main, "mnuAbout")
+        Click(Main, "btnEncodeShowSystable")
+        Click(Main, "btnDevOpen")
+        Dim Dev = OO_00oOO.Forms("Dev")
+        Assert.Equal("Sys_TemplateParameters", Dev.Controls("ComboBox1").Text)
+        Click(Dev, "btnOpenPositions")
+        Assert.Equal("Sys_CellPosition", OO_00oOO.MainTable.Name)
+        Click(Dev, "btnHideQAT")
+        Assert.False(OO_00oOO.QAT.Visible Or OO_00oOO.TableCaptionVisible)
+        Answer("OK|新表", "OK|改名", "OK")
+        For Each b In {"btnAddTable", "btnRename", "Button1", "btnAppearance", "btnStructure", "btnFieldTypeModify", "btnConsole"}
+            Click(Dev, b)
+        Next
+        Assert.True(OO_00oOO.Tables.Contains("新表") And OO_00oOO.Tables.Contains("改名"))
+        Assert.Equal({"Table", "Structure", "Column", "Command"}, Application.OpenForms.Cast(Of Form).Select(Function(f) f.Text).Skip(2).ToArray())
+        Assert.Null(Dev.Window)
+    End Sub
+
+    <Fact>
+    Public Sub Job13_PositionRowsAddInsertCopyDelete()
+        Start()
+        Dim Edit = Show("LiumaEdit")
+        Dim T As Foxtable.Table = Edit.Controls("tblPosition").Table
+        Answer("OK", "OK", "OK|3")
+        Click(Edit, "btnTableCopy")
+        Click(Edit, "btnTableDel")
+        Click(Edit, "btnTableAdd")
+        T.Current("FieldName") = "姓名"
+        Click(Edit, "btnTableAddMore")
+        Click(Edit, "btnTableInsert")
+        Assert.Equal(5, T.Rows.Count)
+        T.Position = 0
+        Click(Edit, "btnTableCopy")
+        Assert.Equal(2, T.Rows.Where(Function(r) r("FieldName") = "姓名").Count)
+        Click(Edit, "btnTableDel")
+        Assert.Equal(5, T.Rows.Count)
+        Assert.Equal(0, T.Rows(0)("LMIdentify"))
+    End Sub
+
+    <Fact>
+    Public Sub Job14_TemplateAndDataSourceFilesChosenAndOpened()
+        Start()
+        DataBook()
+        Dim Edit = Show("LiumaEdit")
+        File.WriteAllText(Folder & "tpl.xls", "")
+        Answer("Open|" & Folder & "tpl.xls", "OK")
+        Click(Edit, "btnOpenFileTemplate")
+        Assert.Equal(".\tpl.xls", Edit.Controls("txtTemplateFileName").Text)
+        Raise(Edit.Controls("lblFileTipTemplate"), "OnClick")
+        Edit.Controls("txtDataSource").Text = ".\data.xls"
+        Raise(Edit.Controls("lblFileTipDataSource"), "OnClick")
+        Edit.Controls("txtDataSource").Text = ".\none.xls"
+        Raise(Edit.Controls("lblFileTipDataSource"), "OnClick")
+        Assert.Equal(Folder & "tpl.xls" & vbLf & Folder & "data.xls" & vbLf, Opened())
+    End Sub
+
+    <Fact>
+    Public Sub Job15_DataSourceDialogListsSheetsPreviewsAndGivesFields()
+        Start()
+        DataBook()
+        Dim Edit = Show("LiumaEdit")
+        Dim Sheets As String = "", Preview As Integer
+        Answer(New Action(Of Form)(Sub(f)
+                                       Dim Dlg = OO_00oOO.Forms("DataSource")
+                                       Click(Dlg, "cmbInputFile")
+                                       Dim Box As ComboBox = Dlg.Controls("ComboBox1")
+                                       Sheets = String.Join("|", Box.Items.Cast(Of String))
+                                       Box.SelectedIndex = 0
+                                       Click(Dlg, "btnFetchData")
+                                       Preview = Dlg.Controls("Table1").Table.Rows.Count
+                                       Click(Dlg, "btnChooseDataSourceDone")
+                                   End Sub), "Open|" & Folder & "data.xls")
+        Click(Edit, "btnDataSource")
+        Assert.Equal("B|A", Sheets)
+        Assert.Equal(2, Preview)
+        Assert.Equal("[.\data.xls]B", OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value"))
+        Assert.Equal("姓名|金额", Edit.Controls("tblPosition").Table.Cols("FieldName").ComboList)
+    End Sub
+
+    <Fact>
+    Public Sub Job16_ReportOptions()
+        Dim Report = Reports()
+        Dim Status = Report.Strips("stStatusBar").Items("lblInfo1")
+        Report.Controls("cboxModel").SelectedIndex = 1
+        Assert.Equal("紧凑: 去掉空行后输出.", Status.Text)
+        Report.Controls("cbxPicModel").SelectedIndex = 0
+        Assert.Equal("原图: 按图片原始大小插入.", Status.Text)
+        Raise(Report.Controls("txttrhFileNameRule"), "OnMouseHover")
+        Assert.StartsWith("输出的报表文件规则", Status.Text)
+        Answer("OK")
+        Report.Controls("cbxValueKeySearchExcelFileIdFilePathTplKeyField").SelectedIndex = 1
+        Report.Controls("txtIdFilePath").Value = "/out"
+        Report.Controls("txtIdFilePathTplVl").Value = ""
+        Assert.Equal("/out\", Report.Controls("txtIdFilePath").Text)
+        Assert.Equal("\", Report.Controls("txtIdFilePathTplVl").Text)
+    End Sub
+
+    <Fact>
+    Public Sub Job17_PowerPointTestAddsATitleSlideOnA16To9Page()
+        Dim Report = Reports()
+        Dim Out As New StringWriter, Old = Console.Out
+        Console.SetOut(Out)
+        Click(Report, "btnNext")
+        Click(Report, "btnNext")
+        Answer("OK")
+        Click(Report, "btbCreatePptTest")
+        Console.SetOut(Old)
+        Assert.Contains("Slide 1: ppLayoutTitle, 959.8 x 540.0 points", Out.ToString())
+    End Sub
+End Class
+
+Public Class Rules
+    Inherits Harness
+
+    <Fact>
+    Public Sub GetAppPathTurnsProjectPathsRelativeAndBack()
+        Start()
+        Dim AppPath = Function(p, mode) OO_00oOO.Functions.Execute("getAppPath", {p, mode})
+        Assert.Equal(".\d\a.xls", AppPath(OO_00oOO.ProjectPath & "d\a.xls", 0))
+        Assert.Equal(OO_00oOO.ProjectPath & "d\a.xls", AppPath(".\d\a.xls", 1))
+        Assert.Equal("/elsewhere/a.xls", AppPath("/elsewhere/a.xls", 0))
+        Assert.Equal("B", AppPath("B", 1))
+    End Sub
+
+    <Fact>
+    Public Sub CommandsRefuseWithoutASavedTemplate()
+        Dim Main = Start()
+        For Each m In {"mnuEditLiuma", "mnuDeleteLiuma", "mnuExport", "mnuReport"}
+            OO_00oOO.Vars.Var("LM_Current_Identify") = 1
+            RibbonMenu.StatusBar.Message1 = ""
+            Click(Main, m)
+            Assert.Equal("无记录或出错,无法操作.", RibbonMenu.StatusBar.Message1)
+        Next
+        Click(Main, "mnuCreateLiuma")
+        Answer("OK")
+        Click(OO_00oOO.Forms("LiumaEdit"), "mnuReport")
+        Assert.Null(OO_00oOO.Forms("CreateReports").Window)
+    End Sub
+
+    <Fact>
+    Public Sub ImportAndExportNeedOffice()
+        Dim Main = Start()
+        Template("甲")
+        Microsoft.Office.Interop.PowerPoint.Application.Installed = False
+        Answer("OK", "OK")
+        Click(Main, "mnuImport")
+        Click(Main, "mnuExport")
+        Microsoft.Office.Interop.PowerPoint.Application.Installed = True
+        Assert.Single(OO_00oOO.DataTables("Sys_TemplateParameters").Select(""))
+    End Sub
+
+    <Fact>
+    Public Sub DataSourceDialogTypedPathAccessCsvAndOk()
+        Start()
+        DataBook()
+        Dim Dlg = Show("DataSource")
+        Dlg.Controls("TextBox1").Text = ".\data.xls"
+        Click(Dlg, "cmbInputFileExcel")
+        Assert.Equal(2, Dlg.Controls("ComboBox1").Items.Count)
+        Dlg.Controls("TextBox1").Text = ".\t.mdb"
+        Answer("OK", "OK")
+        Click(Dlg, "cmbInputFileExcel")
+        Assert.True(Dlg.Controls("pnlAccessUsrPwd").Visible)
+        Dlg.Controls("TextBox1").Text = ".\t.csv"
+        Click(Dlg, "cmbInputFileExcel")
+        Assert.True(Dlg.Controls("chkCsv").Visible)
+        Click(Dlg, "btnOk")
+        Assert.Equal(".\t.csv", OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value"))
     End Sub
 End Class
