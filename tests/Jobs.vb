@@ -7,6 +7,8 @@ Public Class Jobs
         Assert.True(OO_00oOO.Window.Visible)
         Assert.IsType(Of TreeView)(Main.Controls("TreeView1"))
         Assert.False(Main.Controls("TabControl1").ShowTabs)
+        Assert.Equal(FlatStyle.Flat, Main.Controls("btnRefresh").FlatStyle)
+        Assert.Equal(ToolStripRenderMode.System, Main.Strips("mnuStripLeft").RenderMode)
     End Sub
 
     <Fact>
