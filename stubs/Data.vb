@@ -53,7 +53,7 @@ Namespace Foxtable
         End Sub
 
         Public Sub Save()
-            If Table IsNot Nothing Then Table.Binding.EndEdit()
+            Table.Binding.EndEdit()
             Inner.AcceptChanges()
             Write()
         End Sub

@@ -113,8 +113,9 @@ Namespace Foxtable.WinForm
                 a.Form = Form
                 Method.Invoke(Nothing, {a})
             Catch ex As Exception
-                Console.Error.WriteLine(If(ex.InnerException, ex))
-                RibbonMenu.StatusBar.Message1 = If(ex.InnerException, ex).Message
+                Dim cause = If(ex.InnerException, ex)
+                Console.Error.WriteLine(cause)
+                RibbonMenu.StatusBar.Message1 = cause.Message
             End Try
         End Sub
     End Class
