@@ -174,7 +174,7 @@ Public Module UserCode
 
     Public Sub btnApplyIdentify_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim LiumaIdentify As Integer
-        LiumaIdentify=e.Form.Controls("txtIdentify").text
+        LiumaIdentify=Val(e.Form.Controls("txtIdentify").text)
         Dim tblPosition As Foxtable.Table
         ' 0 means no identify was entered, so the current template's identify is used and written
         ' back into the box.
@@ -226,7 +226,7 @@ Public Module UserCode
                     OO_00oOO.Vars.Var("LM_Current_Identify")= tblTemplate.Current("_Identify")
                     OO_00oOO.Vars.Var("LM_Current_DataSource") = tblTemplate.current("DataSource")
                     Dim I as Integer
-                    For I = 0 to (tblTemplateParameters.Rows.Count)
+                    For I = 0 to (tblTemplateParameters.Rows.Count - 1)
                         If tblTemplateParameters.Rows(I)("_Identify") = LiumaIdentify Then
                             ' Moving the position makes the matching template row current before
                             ' LiumaEdit opens.

@@ -20,6 +20,7 @@ Public Class Jobs
         Edit.Controls("txtLMName").Text = "月报"
         Click(Edit, "btnTableAdd")
         Edit.Controls("tblPosition").Table.Current("FieldName") = "姓名"
+        Edit.Controls("txtIdentify").Text = ""
         Click(Edit, "mnuSaveLiuma")
         Assert.Equal("保存完毕.", Edit.Strips("stStatusBar").Items("lblInfo1").Text)
         Assert.Equal(1, Edit.Controls("tblPosition").Table.Rows.Count)
