@@ -4,10 +4,10 @@ Public Module Functions
     ' a full path; anything else comes back unchanged.
     Public Function getAppPath(ByVal Args() As Object) As Object
         Dim FilePath As String = Args(0) & ""
-        If Args(1) = 0 AndAlso FilePath.StartsWith(OO_00oOO.ProjectPath, StringComparison.OrdinalIgnoreCase) Then
-            Return ".\" & FilePath.Substring(OO_00oOO.ProjectPath.Length)
+        If Args(1) = 0 AndAlso FilePath.StartsWith(Host.ProjectPath, StringComparison.OrdinalIgnoreCase) Then
+            Return ".\" & FilePath.Substring(Host.ProjectPath.Length)
         ElseIf Args(1) = 1 AndAlso FilePath.StartsWith(".\") Then
-            Return OO_00oOO.ProjectPath & FilePath.Substring(2)
+            Return Host.ProjectPath & FilePath.Substring(2)
         End If
         Return FilePath
     End Function
@@ -26,7 +26,7 @@ Public Module Functions
     Public Function PdfTree(ByVal Args() As Object) As Object
         Dim Tree As TreeView = Args(0)
         Tree.Nodes.Clear()
-        For Each r As DataRow In OO_00oOO.DataTables("Sys_TemplateParameters").Select("")
+        For Each r As DataRow In Host.DataTables("Sys_TemplateParameters").Select("")
             Tree.Nodes.Add(r("LMName") & "")
         Next
         Return Nothing
@@ -63,8 +63,8 @@ Public Module Functions
 
     ' Deletes the template and its cell positions, and saves both tables.
     Public Function deleteLiuma(ByVal Args() As Object) As Object
-        Dim Templates As DataTable = OO_00oOO.DataTables("Sys_TemplateParameters")
-        Dim Positions As DataTable = OO_00oOO.DataTables("Sys_CellPosition")
+        Dim Templates As DataTable = Host.DataTables("Sys_TemplateParameters")
+        Dim Positions As DataTable = Host.DataTables("Sys_CellPosition")
         Templates.Find("_Identify = " & Args(0)).Delete()
         For Each r As DataRow In Positions.Select("LMIdentify = " & Args(0))
             r.Delete()
@@ -90,8 +90,8 @@ Public Module Functions
         dlg.Filter = "Excel文件|*.xls"
         If dlg.ShowDialog() <> DialogResult.OK Then Return Nothing
         Dim Book As New Foxtable.XLS.Book()
-        WriteSheet(Book.NewSheet("Template"), OO_00oOO.DataTables("Sys_TemplateParameters"), "_Identify = " & Args(0))
-        WriteSheet(Book.NewSheet("Position"), OO_00oOO.DataTables("Sys_CellPosition"), "LMIdentify = " & Args(0))
+        WriteSheet(Book.NewSheet("Template"), Host.DataTables("Sys_TemplateParameters"), "_Identify = " & Args(0))
+        WriteSheet(Book.NewSheet("Position"), Host.DataTables("Sys_CellPosition"), "LMIdentify = " & Args(0))
         Book.Save(dlg.FileName)
         Return Nothing
     End Function
@@ -117,8 +117,8 @@ Public Module Functions
         dlg.Filter = "Excel文件|*.xls;*.xlsx"
         If dlg.ShowDialog() <> DialogResult.OK Then Return Nothing
         Dim Book As New Foxtable.XLS.Book(dlg.FileName)
-        Dim Identify As Integer = ReadSheet(Book.Sheets("Template"), OO_00oOO.DataTables("Sys_TemplateParameters"), 0)
-        ReadSheet(Book.Sheets("Position"), OO_00oOO.DataTables("Sys_CellPosition"), Identify)
+        Dim Identify As Integer = ReadSheet(Book.Sheets("Template"), Host.DataTables("Sys_TemplateParameters"), 0)
+        ReadSheet(Book.Sheets("Position"), Host.DataTables("Sys_CellPosition"), Identify)
         Return Nothing
     End Function
 

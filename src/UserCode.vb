@@ -6,12 +6,12 @@ Public Module UserCode
 
     Public Sub 打开(ByVal e As Foxtable.ControlEventArgs)
         'MainTable=Tables[e.Sender.Text] 将捕获按钮控件上的文字, 并设置为该执行表达式的主表
-        OO_00oOO.MainTable=OO_00oOO.Tables(e.Sender.Text)
+        Host.MainTable=Host.Tables(e.Sender.Text)
     End Sub
 
     Public Sub 隐藏工具栏(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.QAT.Visible=False
-        OO_00oOO.TableCaptionVisible=False
+        Host.QAT.Visible=False
+        Host.TableCaptionVisible=False
     End Sub
 
     Public Sub 创建桌面快捷方式(ByVal e As Foxtable.ControlEventArgs)
@@ -22,14 +22,14 @@ Public Module UserCode
         FileName=DeskPath & "\" & FileName
         oShortcut=objShell.CreateShortcut(FileName)
         '目标文件或者数据库文件
-        If OO_00oOO.FileSys.FileExists(OO_00oOO.ApplicationPath & "Liuma.exe") then
-            oShortcut.TargetPath= OO_00oOO.ApplicationPath & "Liuma.exe"
+        If Host.FileSys.FileExists(Host.ApplicationPath & "Liuma.exe") then
+            oShortcut.TargetPath= Host.ApplicationPath & "Liuma.exe"
         Else
-            oShortcut.TargetPath= OO_00oOO.ApplicationPath & "Liuma-project.exe"
+            oShortcut.TargetPath= Host.ApplicationPath & "Liuma-project.exe"
         End If
         ' ",0" selects the first icon in the .ico file.
-        oShortcut.IconLocation=OO_00oOO.ProjectPath & "horse64.ico,0"
-        oShortcut.WorkingDirectory=OO_00oOO.ApplicationPath
+        oShortcut.IconLocation=Host.ProjectPath & "horse64.ico,0"
+        oShortcut.WorkingDirectory=Host.ApplicationPath
         '清单设置启动目录
         oShortcut.Save()
         '清单保存快捷方式
@@ -55,15 +55,15 @@ Public Module UserCode
         Dim 主题风格描述 As String=""
         ' Finds the description row by type 'Model' and the selected value, and shows its remark
         ' in the status bar.
-        Dim Row As DataRow=OO_00oOO.DataTables("sys_Paramters").Find("pa_type = 'Model' And pa_value = '" & e.Sender.Value & "'","",0)
+        Dim Row As DataRow=Host.DataTables("sys_Paramters").Find("pa_type = 'Model' And pa_value = '" & e.Sender.Value & "'","",0)
         主题风格描述=Row("pa_remark")
         e.Form.Strips("stStatusBar").Items("lblInfo1").Text=主题风格描述
     End Sub
 
     Public Sub 设置树(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Functions.Execute("LiumaTree",e)
+        Host.Functions.Execute("LiumaTree",e)
         Dim dt As DataTable
-        dt=OO_00oOO.DataTables("Sys_TemplateParameters")
+        dt=Host.DataTables("Sys_TemplateParameters")
         dt.Load(True)
     End Sub
 
@@ -87,19 +87,19 @@ Public Module UserCode
         Dim cbTablesData as Foxtable.WinForm.ComboBox
         cbTablesData = e.Form.Controls("ComboBox1")
         cbTablesData.Items.Clear()
-        For Each tbl As Foxtable.Table In OO_00oOO.Tables
+        For Each tbl As Foxtable.Table In Host.Tables
             cbTablesData.Items.Add(tbl.Name)
         Next
         ' Preselects the table that is current in the main window.
-        cbTablesData.Text = OO_00oOO.CurrentTable.Name
+        cbTablesData.Text = Host.CurrentTable.Name
 
     End Sub
 
     Public Sub 窗体_加载完成(ByVal e As Foxtable.FormEventArgs)
-        OO_00oOO.Functions.Execute("PdfTree",e.Form.Controls("TreeView1"))
+        Host.Functions.Execute("PdfTree",e.Form.Controls("TreeView1"))
 
-        OO_00oOO.Functions.Execute("SetControlStyle",e.Form)
-        OO_00oOO.Functions.Execute("SetFormStripsStyle",e.Form)
+        Host.Functions.Execute("SetControlStyle",e.Form)
+        Host.Functions.Execute("SetFormStripsStyle",e.Form)
         Dim Tab As Foxtable.WinForm.TabControl=e.Form.Controls("TabControl1")
         ' With the tab headers hidden, pages change only through code, as in the step buttons.
         Tab.ShowTabs =False
@@ -127,9 +127,9 @@ Public Module UserCode
     Public Sub btnDataSource_Click(ByVal e As Foxtable.ControlEventArgs)
         ' The variable is reset first so that a value left by an earlier pick is not taken as this
         ' one.
-        OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value")=""
-        OO_00oOO.Forms("DataSource").Open
-        If OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value") = "" Then
+        Host.Vars.Var("Var_CellButton_DataSource_Value")=""
+        Host.Forms("DataSource").Open
+        If Host.Vars.Var("Var_CellButton_DataSource_Value") = "" Then
             '取消了,什么也不做
         End If
         Dim btnImport as Foxtable.WinForm.Button
@@ -146,7 +146,7 @@ Public Module UserCode
             For Each r in tblData.Table.Rows
                 ' Inverts the check column of every row. The column name comes from the
                 ' Var_CheckText_Cn variable.
-                r.Item(OO_00oOO.Vars.Var("Var_CheckText_Cn")) = NOT r.Item(OO_00oOO.Vars.Var("Var_CheckText_Cn"))
+                r.Item(Host.Vars.Var("Var_CheckText_Cn")) = NOT r.Item(Host.Vars.Var("Var_CheckText_Cn"))
             Next
         Catch ex As Exception
 
@@ -154,7 +154,7 @@ Public Module UserCode
     End Sub
 
     Public Sub 窗体_打开(ByVal e As Foxtable.FormEventArgs)
-        OO_00oOO.Functions.Execute("SetControlStyle",e.Form)
+        Host.Functions.Execute("SetControlStyle",e.Form)
         Dim Tab As Foxtable.WinForm.TabControl=e.Form.Controls("TabControl1")
         ' With the headers hidden, the page can only be changed by code.
         Tab.ShowTabs =False
@@ -179,7 +179,7 @@ Public Module UserCode
         ' 0 means no identify was entered, so the current template's identify is used and written
         ' back into the box.
         If LiumaIdentify = 0 Then
-            LiumaIdentify=OO_00oOO.Tables("Sys_TemplateParameters").Current("_Identify")
+            LiumaIdentify=Host.Tables("Sys_TemplateParameters").Current("_Identify")
             e.Form.Controls("txtIdentify").text=LiumaIdentify
         End If
         tblPosition=e.Form.Controls("tblPosition").Table
@@ -204,15 +204,15 @@ Public Module UserCode
     Public Sub mnuStripLeft_Click(ByVal e as Foxtable.StripItemEventArgs)
         Try
             Dim tblTemplateParameters As Table
-            tblTemplateParameters = OO_00oOO.Tables("Sys_TemplateParameters")
+            tblTemplateParameters = Host.Tables("Sys_TemplateParameters")
             Dim tblTemplate as Foxtable.Table
             tblTemplate = e.Form.Controls("tblTemplate").Table
             Dim CommandName As String = e.StripItem.Name
             Select Case CommandName
                 Case "mnuCreateLiuma"
                     ' 0 tells LiumaEdit that it is creating rather than editing.
-                    OO_00oOO.Vars.Var("LM_Current_Identify") = 0                            
-                    OO_00oOO.Forms("LiumaEdit").Show()
+                    Host.Vars.Var("LM_Current_Identify") = 0                            
+                    Host.Forms("LiumaEdit").Show()
                     '其它处理过程
                 Case "mnuEditLiuma"
                     
@@ -223,8 +223,8 @@ Public Module UserCode
                     End If
                     Dim LiumaIdentify As Integer= tblTemplate.Current("_Identify")
                     ' LiumaEdit reads the template identify and data source from these globals.
-                    OO_00oOO.Vars.Var("LM_Current_Identify")= tblTemplate.Current("_Identify")
-                    OO_00oOO.Vars.Var("LM_Current_DataSource") = tblTemplate.current("DataSource")
+                    Host.Vars.Var("LM_Current_Identify")= tblTemplate.Current("_Identify")
+                    Host.Vars.Var("LM_Current_DataSource") = tblTemplate.current("DataSource")
                     Dim I as Integer
                     For I = 0 to (tblTemplateParameters.Rows.Count - 1)
                         If tblTemplateParameters.Rows(I)("_Identify") = LiumaIdentify Then
@@ -234,7 +234,7 @@ Public Module UserCode
                             Exit For
                         End If
                     Next
-                    OO_00oOO.Forms("LiumaEdit").Show()
+                    Host.Forms("LiumaEdit").Show()
                 Case "mnuDeleteLiuma"
                     
                     If tblTemplate.rows.count < 1 Then
@@ -245,7 +245,7 @@ Public Module UserCode
                     ' everything unchanged.
                     Dim Result As DialogResult=MessageBox.Show("确定删除【" & tblTemplate.current("LMName") & "】吗?","提示",MessageBoxButtons.YesNo,MessageBoxIcon.Exclamation)
                     If Result=DialogResult.Yes Then
-                        OO_00oOO.Functions.Execute("deleteLiuma",tblTemplate.Current("_Identify"))
+                        Host.Functions.Execute("deleteLiuma",tblTemplate.Current("_Identify"))
                     End If   
                 Case "mnuCompact"
                     RibbonMenu.StatusBar.Message1 = "优化系统中..."
@@ -254,8 +254,8 @@ Public Module UserCode
                 Case "mnuInit"
                     Dim Result As DialogResult=MessageBox.Show("确定初始化数据吗 ? 这将清除全部用户数据 !","流马",MessageBoxButtons.YesNo,MessageBoxIcon.Exclamation)
                     If Result=DialogResult.Yes Then
-                        OO_00oOO.DataTables("Sys_CellPosition").DataRows.Clear(True)
-                        OO_00oOO.DataTables("Sys_TemplateParameters").DataRows.Clear(True)
+                        Host.DataTables("Sys_CellPosition").DataRows.Clear(True)
+                        Host.DataTables("Sys_TemplateParameters").DataRows.Clear(True)
                         Dim btnRefresh as Foxtable.WinForm.Button
                         btnRefresh = e.Form.Controls("btnRefresh")
                         ' Reloads the views after both tables have been emptied.
@@ -264,8 +264,8 @@ Public Module UserCode
                 Case "mnuImport"
                     
                     ' Import and export both need Office components, so the check comes first.
-                    If  OO_00oOO.Functions.Execute("checkOfficeComponentsExist") Then
-                        OO_00oOO.Functions.Execute("LiumaImport")
+                    If  Host.Functions.Execute("checkOfficeComponentsExist") Then
+                        Host.Functions.Execute("LiumaImport")
                     Else
                         MessageBox.Show("您的系统未安装Office环境,无法继续!")
                         Return
@@ -279,21 +279,21 @@ Public Module UserCode
                     
                     ' The empty-list check runs before the Office check, so there is always a
                     ' current row to export.
-                    If  OO_00oOO.Functions.Execute("checkOfficeComponentsExist") Then
+                    If  Host.Functions.Execute("checkOfficeComponentsExist") Then
                         Dim LiumaId As Integer = tblTemplate.Current("_Identify")
-                        OO_00oOO.Functions.Execute("LiumaExport",LiumaId)
+                        Host.Functions.Execute("LiumaExport",LiumaId)
                     Else
                         MessageBox.Show("您的系统未安装Office环境,无法继续!")
                         Return
                     End If
 
                 Case "mnuSetting"
-                    OO_00oOO.Forms("Setting").Open(Integer.MaxValue,Integer.MaxValue)
-                    OO_00oOO.Vars.Var("Setting_TabIndex") = 0
+                    Host.Forms("Setting").Open(Integer.MaxValue,Integer.MaxValue)
+                    Host.Vars.Var("Setting_TabIndex") = 0
                 Case "mnuReport"
                     ' 0 is the value set for a new, unsaved template, and also the value before
                     ' any template was chosen.
-                    If OO_00oOO.Vars.Var("LM_Current_Identify") = 0 Then
+                    If Host.Vars.Var("LM_Current_Identify") = 0 Then
                         RibbonMenu.StatusBar.Message1 = "请先在列表中选择要生成的【流马】(数据记录)."
                         Exit Sub
                     End If
@@ -301,7 +301,7 @@ Public Module UserCode
                         RibbonMenu.StatusBar.Message1 = "无记录或出错,无法操作."
                         Exit Sub
                     End If 
-                    OO_00oOO.Forms("CreateReports").Open()
+                    Host.Forms("CreateReports").Open()
                     '输出到报表文件,如free/无需编号的一对一报表
                 Case "mnuAbout"
                     Dim TabControl1 as Foxtable.WinForm.TabControl
@@ -328,7 +328,7 @@ Public Module UserCode
         Dim paramRow as DataRow
         ' Only an existing parameter row is updated. If the row is missing, the splitter distance
         ' is not stored.
-        paramRow = OO_00oOO.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_center'")
+        paramRow = Host.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_center'")
         if not paramRow is Nothing then
             paramRow("pa_value") = e.Sender.SplitterDistance
             paramRow.save
@@ -342,7 +342,7 @@ Public Module UserCode
             Dim r as Foxtable.Row
             For Each r in tblData.Table.Rows
                 ' Sets every row's check column to the checkbox state, rather than toggling it.
-                r.Item(OO_00oOO.Vars.Var("Var_CheckText_Cn")) = e.Sender.Checked
+                r.Item(Host.Vars.Var("Var_CheckText_Cn")) = e.Sender.Checked
             Next
         Catch ex As Exception
 
@@ -352,7 +352,7 @@ Public Module UserCode
     Public Sub cbxPicModel_ValueChanged(ByVal e As Foxtable.ControlEventArgs)
         Dim 主题风格描述 As String=""
         ' Same lookup as for the theme, but under type 'PictureModel'.
-        Dim Row As DataRow=OO_00oOO.DataTables("sys_Paramters").Find("pa_type = 'PictureModel' And pa_value = '" & e.Sender.Value & "'","",0)
+        Dim Row As DataRow=Host.DataTables("sys_Paramters").Find("pa_type = 'PictureModel' And pa_value = '" & e.Sender.Value & "'","",0)
         主题风格描述=Row("pa_remark")
         e.Form.Strips("stStatusBar").Items("lblInfo1").Text=主题风格描述
     End Sub
@@ -365,15 +365,15 @@ Public Module UserCode
         Dim 数据源 As String=e.Form.Controls("txtDataSource").text
         Dim 数据表 As String=e.Form.Controls("txtDataSourceTable").text
         '处理变量
-        数据源=OO_00oOO.Functions.Execute("getAppPath",{数据源,1})
-        数据表=OO_00oOO.Functions.Execute("getAppPath",{数据表,1})
+        数据源=Host.Functions.Execute("getAppPath",{数据源,1})
+        数据表=Host.Functions.Execute("getAppPath",{数据表,1})
 
         '加载数据表信息
         Dim tblPosition As Foxtable.WinForm.Table
         tblPosition=e.Form.Controls("tblPosition")
         
         ' The FieldName column can only be chosen from the fields of the chosen data source.
-        tblPosition.Table.Cols("FieldName").comboList=OO_00oOO.Functions.Execute("getDataSourceFields",{数据源,数据表})
+        tblPosition.Table.Cols("FieldName").comboList=Host.Functions.Execute("getDataSourceFields",{数据源,数据表})
         '根据数据源加载数据字段队列
     End Sub
 
@@ -387,10 +387,10 @@ Public Module UserCode
             Dim f As String=fdTplFile.FileName
             Dim fullpath as string = f
             Dim tblTemplateParameters As Table
-            tblTemplateParameters = OO_00oOO.Tables("Sys_TemplateParameters")
+            tblTemplateParameters = Host.Tables("Sys_TemplateParameters")
             ' The data source is stored in relative form, while fullpath keeps the absolute path
             ' for reading the file.
-            f=OO_00oOO.Functions.Execute("getAppPath",{f,0})
+            f=Host.Functions.Execute("getAppPath",{f,0})
             tblTemplateParameters.current("DataSource")=f
             If fullpath.EndsWith(".xls") or fullpath.EndsWith(".xlsx") Then
                 Dim xlsBook AS new Foxtable.XLS.Book(fullpath)
@@ -419,16 +419,16 @@ Public Module UserCode
                 End If
                 MessageBox.Show(strConnection)
                 '连接测试
-                If OO_00oOO.Connections.Contains(strConnectionName) Then
-                    OO_00oOO.Connections.Delete(strConnectionName)
+                If Host.Connections.Contains(strConnectionName) Then
+                    Host.Connections.Delete(strConnectionName)
                 End If
-                OO_00oOO.Connections.Add(strConnectionName,strConnection)
+                Host.Connections.Add(strConnectionName,strConnection)
 
-                If OO_00oOO.Connections.TryConnect(strConnectionName)=False Then
+                If Host.Connections.TryConnect(strConnectionName)=False Then
                     MessageBox.Show("数据源无法连通! 尝试填入用户和密码,重试看看.")
                 Else
                 
-                    Dim arrNames as List(Of String)= OO_00oOO.Connections(strConnectionName).GetTableNames()
+                    Dim arrNames as List(Of String)= Host.Connections(strConnectionName).GetTableNames()
                     MessageBox.Show(arrNames.Count)
                     For each strTableName as String in arrNames
                         tbls = strTableName & "|" & tbls
@@ -458,7 +458,7 @@ Public Module UserCode
 
     Public Sub lblTabLiumaTemplates_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim MainTabs as Foxtable.WinForm.TabControl
-        MainTabs = OO_00oOO.Forms("LiumaMain").Controls("TabControl1")
+        MainTabs = Host.Forms("LiumaMain").Controls("TabControl1")
         MainTabs.SelectedIndex = 3
     End Sub
 
@@ -478,20 +478,20 @@ Public Module UserCode
         If fdTplFile.ShowDialog=DialogResult.OK Then
             Dim f As String=fdTplFile.FileName
             '形成相对路径
-            f=OO_00oOO.Functions.Execute("getAppPath",{f,0})
+            f=Host.Functions.Execute("getAppPath",{f,0})
             Dim tblTemplateParameters As Table
-            tblTemplateParameters = OO_00oOO.Tables("Sys_TemplateParameters")
+            tblTemplateParameters = Host.Tables("Sys_TemplateParameters")
             tblTemplateParameters.current("TemplateFileName")= f
         End If
     End Sub
 
     Public Sub btnOk_Click(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value")=e.Form.Controls("TextBox1").text
+        Host.Vars.Var("Var_CellButton_DataSource_Value")=e.Form.Controls("TextBox1").text
         e.Form.Close()
     End Sub
 
     Public Sub 窗体_GotFocus(ByVal e As Foxtable.FormEventArgs)
-        OO_00oOO.Functions.Execute("SetControlStyle",e.Form)
+        Host.Functions.Execute("SetControlStyle",e.Form)
     End Sub
 
     Public Sub 窗体_LostFocus(ByVal e As Foxtable.FormEventArgs)
@@ -517,7 +517,7 @@ Public Module UserCode
                     ' 5 is the default offered in the input box. Rows are added only if the user
                     ' confirms.
                     cnt = 5
-                    If OO_00oOO.InputValue(cnt, "增加行", "请输入要增加的行数:") Then
+                    If Host.InputValue(cnt, "增加行", "请输入要增加的行数:") Then
                         tblPosition.Table.AddNew(cnt)
                     End If
                 Case "btnTableInsert"
@@ -546,8 +546,8 @@ Public Module UserCode
         Select LableName
             Case "lblFileTipTemplate"
                 Dim 文件名称 As string=e.Form.Controls("txtTemplateFileName").text
-                文件名称=OO_00oOO.Functions.Execute("getAppPath",{文件名称,1}) '拼接路径并处理为绝对路径
-                If OO_00oOO.FileSys.FileExists(文件名称) Then
+                文件名称=Host.Functions.Execute("getAppPath",{文件名称,1}) '拼接路径并处理为绝对路径
+                If Host.FileSys.FileExists(文件名称) Then
                     Dim p As New Foxtable.Process
                     p.File=文件名称
                     p.Start()
@@ -556,8 +556,8 @@ Public Module UserCode
                 End If
             Case "lblFileTipDataSource"
                 Dim 文件名称 As string=e.Form.Controls("txtDataSource").text
-                文件名称=OO_00oOO.Functions.Execute("getAppPath",{文件名称,1}) '拼接路径并处理为绝对路径
-                If OO_00oOO.FileSys.FileExists(文件名称) Then
+                文件名称=Host.Functions.Execute("getAppPath",{文件名称,1}) '拼接路径并处理为绝对路径
+                If Host.FileSys.FileExists(文件名称) Then
                     Dim p As New Foxtable.Process
                     p.File=文件名称
                     p.Start()
@@ -582,7 +582,7 @@ Public Module UserCode
         fake = e.Form.Controls("btnFocused")
         fake.Select
         Dim tblTemplateParameters As Table
-        tblTemplateParameters = OO_00oOO.Tables("Sys_TemplateParameters")
+        tblTemplateParameters = Host.Tables("Sys_TemplateParameters")
 
         Dim tblPosition as Foxtable.Table
         tblPosition=e.Form.Controls("tblPosition").Table
@@ -593,7 +593,7 @@ Public Module UserCode
             Case "mnuCreateLiuma"
                 ' Identify 0 marks a template that has not been saved yet. The report commands
                 ' refuse to run while it is 0.
-                OO_00oOO.Vars.Var("LM_Current_Identify") = 0                            
+                Host.Vars.Var("LM_Current_Identify") = 0                            
                 tblTemplateParameters.AddNew()
                 e.Form.Controls("txtIdentify").text = 0
                 ' Only position rows still carrying LMIdentify 0 are shown, so the new template
@@ -615,9 +615,9 @@ Public Module UserCode
                     MessageBox.Show("未保存,无法输出报表.")
                     Return
                 End If
-                OO_00oOO.Vars.Var("LM_Current_Identify") = e.Form.Controls("txtIdentify").text
-                OO_00oOO.Vars.Var("LM_Current_LMName") = e.Form.Controls("txtLMName").text
-                OO_00oOO.Forms("CreateReports").Open()
+                Host.Vars.Var("LM_Current_Identify") = e.Form.Controls("txtIdentify").text
+                Host.Vars.Var("LM_Current_LMName") = e.Form.Controls("txtLMName").text
+                Host.Forms("CreateReports").Open()
         End Select 
     End Sub
 
@@ -631,7 +631,7 @@ Public Module UserCode
 
     Public Sub HideLeft_ValueChanged(ByVal e As Foxtable.ControlEventArgs)
         Dim RowSDLR as DataRow
-        Dim tblParamters as DataTable = OO_00oOO.DataTables("sys_Paramters")
+        Dim tblParamters as DataTable = Host.DataTables("sys_Paramters")
         ' Saves the left splitter distance, but only into a row that already exists.
         RowSDLR=tblParamters.Find("pa_type = 'SplitterDistance_main_left'")
         If not RowSDLR is Nothing then
@@ -641,7 +641,7 @@ Public Module UserCode
     End Sub
 
     Public Sub Button1_Click(ByVal e As Foxtable.ControlEventArgs)
-        MessageBox.Show(OO_00oOO.Tables("Sys_TemplateParameters").Current("_Identify"))
+        MessageBox.Show(Host.Tables("Sys_TemplateParameters").Current("_Identify"))
     End Sub
 
     Public Sub btnFetchData_Click(ByVal e As Foxtable.ControlEventArgs)
@@ -656,7 +656,7 @@ Public Module UserCode
             Dim fullpath as String
 
             fullpath=e.Form.Controls("TextBox1").text
-            fullpath=OO_00oOO.Functions.Execute("getAppPath",{fullpath,1})
+            fullpath=Host.Functions.Execute("getAppPath",{fullpath,1})
 
             ip.SourcePath= fullpath
             ip.SourceTableName = e.Form.Controls("ComboBox1").Value
@@ -666,7 +666,7 @@ Public Module UserCode
 
             Dim tblTempDataFrom as Foxtable.WinForm.Table
             tblTempDataFrom = e.Form.Controls("Table1")
-            tblTempDataFrom.Table.DataSource = OO_00oOO.DataTables(tempTableName)
+            tblTempDataFrom.Table.DataSource = Host.DataTables(tempTableName)
             ' Only rows whose _Identify is below 101 are shown, which the status text reports as
             ' the first 100 records.
             tblTempDataFrom.Table.Filter="[_Identify]<101"
@@ -689,7 +689,7 @@ Public Module UserCode
         cbTables=e.Form.Controls("ComboBox1")
         Dim tbls as string
         Dim fullpath as string = e.Form.Controls("TextBox1").text
-        fullpath=OO_00oOO.Functions.Execute("getAppPath",{fullpath,1})
+        fullpath=Host.Functions.Execute("getAppPath",{fullpath,1})
 
         If fullpath.EndsWith(".xls") or fullpath.EndsWith(".xlsx") Then
             Dim xlsBook AS new Foxtable.XLS.Book(fullpath)
@@ -715,16 +715,16 @@ Public Module UserCode
             End If
             MessageBox.Show(strConnection)
             '连接测试
-            If OO_00oOO.Connections.Contains(strConnectionName) Then
-                OO_00oOO.Connections.Delete(strConnectionName)
+            If Host.Connections.Contains(strConnectionName) Then
+                Host.Connections.Delete(strConnectionName)
             End If
-            OO_00oOO.Connections.Add(strConnectionName,strConnection)
+            Host.Connections.Add(strConnectionName,strConnection)
 
-            If OO_00oOO.Connections.TryConnect(strConnectionName)=False Then
+            If Host.Connections.TryConnect(strConnectionName)=False Then
                 MessageBox.Show("数据源无法连通! 尝试填入用户和密码,重试看看.")
             Else
             
-                Dim arrNames as List(Of String)= OO_00oOO.Connections(strConnectionName).GetTableNames()
+                Dim arrNames as List(Of String)= Host.Connections(strConnectionName).GetTableNames()
                 MessageBox.Show(arrNames.Count)
                 For each strTableName as String in arrNames
                     tbls = strTableName & "|" & tbls
@@ -746,7 +746,7 @@ Public Module UserCode
         Dim app as New Microsoft.Office.Interop.PowerPoint.Application
         MessageBox.Show(1)
         Dim FileName As String
-        FileName = OO_00oOO.ProjectPath & e.Sender.Text & ".pptx"
+        FileName = Host.ProjectPath & e.Sender.Text & ".pptx"
         Dim myPres As Microsoft.Office.Interop.PowerPoint.Presentation
         myPres = app.Presentations.Add(True)
         app.Visible = True
@@ -819,7 +819,7 @@ Public Module UserCode
         End If
         ' btnDataSource_Click clears this variable before opening the dialog, so a dialog closed
         ' any other way leaves it as "".
-        OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value")=dataDBTable
+        Host.Vars.Var("Var_CellButton_DataSource_Value")=dataDBTable
         e.Form.Close()
     End Sub
 
@@ -837,11 +837,11 @@ Public Module UserCode
     End Sub
 
     Public Sub btnDevOpen_Click(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Forms("Dev").Open()
+        Host.Forms("Dev").Open()
     End Sub
 
     Public Sub LiumaEdit_Shown(ByVal e As Foxtable.FormEventArgs)
-        Dim LiumaIdentify As Integer = OO_00oOO.Vars.Var("LM_Current_Identify")
+        Dim LiumaIdentify As Integer = Host.Vars.Var("LM_Current_Identify")
         ' 0 opens the editor in create mode, through its own menu item.
         If LiumaIdentify = 0 Then
             e.Form.Strips("mnuStripLeft").Items("mnuCreateLiuma").PerformClick()
@@ -851,7 +851,7 @@ Public Module UserCode
         Dim tblPosition As Foxtable.Table
         tblPosition = e.Form.Controls("tblPosition").Table
         tblPosition.Filter = "LMIdentify = " & LiumaIdentify
-        If OO_00oOO.Vars.Var("LM_Current_DataSource") <> "" Then
+        If Host.Vars.Var("LM_Current_DataSource") <> "" Then
             Dim btnImport as Foxtable.WinForm.Button
             btnImport = e.Form.Controls("btnLoadDataFields")
             btnImport.PerformClick()
@@ -859,23 +859,23 @@ Public Module UserCode
     End Sub
 
     Public Sub CreateReports_Shown(ByVal e As Foxtable.FormEventArgs)
-        Dim Row As DataRow = OO_00oOO.DataTables("Sys_TemplateParameters").Find("_Identify = " & OO_00oOO.Vars.Var("LM_Current_Identify"))
+        Dim Row As DataRow = Host.DataTables("Sys_TemplateParameters").Find("_Identify = " & Host.Vars.Var("LM_Current_Identify"))
         Dim tempTableName as string = "TempTables_" & Rand.NextString(12)
         Dim ip As New Foxtable.Importer
-        ip.SourcePath = OO_00oOO.Functions.Execute("getAppPath",{Row("DataSource"),1})
+        ip.SourcePath = Host.Functions.Execute("getAppPath",{Row("DataSource"),1})
         ip.SourceTableName = Row("DataSourceTable")
         ip.NewTableName = tempTableName
         ip.Format = "Excel"
         ip.Import()
         ' The check column that the check-all box and the invert button work on.
-        Dim dt As DataTable = OO_00oOO.DataTables(tempTableName)
-        OO_00oOO.Vars.Var("Var_CheckText_Cn") = "选择"
+        Dim dt As DataTable = Host.DataTables(tempTableName)
+        Host.Vars.Var("Var_CheckText_Cn") = "选择"
         dt.DataCols.Add("选择", GetType(Boolean))
         Dim tblData as Foxtable.WinForm.Table
         tblData = e.Form.Controls("tblData")
         tblData.Table.DataSource = dt
         Dim cbxKey as Foxtable.WinForm.ComboBox
         cbxKey = e.Form.Controls("cbxValueKeySearchExcelFileIdFilePathTplKeyField")
-        cbxKey.ComboList = OO_00oOO.Functions.Execute("getDataSourceFields",{ip.SourcePath,ip.SourceTableName})
+        cbxKey.ComboList = Host.Functions.Execute("getDataSourceFields",{ip.SourcePath,ip.SourceTableName})
     End Sub
 End Module

@@ -31,7 +31,7 @@ Namespace Foxtable
 
         Private ReadOnly Property Store As String
             Get
-                Return Path.Combine(OO_00oOO.ProjectPath, "Data", Name & ".xml")
+                Return Path.Combine(Host.ProjectPath, "Data", Name & ".xml")
             End Get
         End Property
 
@@ -101,14 +101,14 @@ Namespace Foxtable
             Set(ByVal value As Object)
                 Inner.EndEdit()
                 Inner(col) = If(value, DBNull.Value)
-                For Each t In OO_00oOO.Tables.Where(Function(x) x.DataTable.Inner Is Inner.Table)
+                For Each t In Host.Tables.Where(Function(x) x.DataTable.Inner Is Inner.Table)
                     t.Binding.ResetBindings(False)
                 Next
             End Set
         End Property
         Public Sub Save()
             Inner.AcceptChanges()
-            OO_00oOO.DataTables(Inner.Table.TableName).Write()
+            Host.DataTables(Inner.Table.TableName).Write()
         End Sub
         Public Sub Delete()
             Inner.Delete()
@@ -271,7 +271,7 @@ Namespace Foxtable
                 Next
             Next
             d.Inner.AcceptChanges()
-            OO_00oOO.Add(d)
+            Host.Add(d)
         End Sub
     End Class
 End Namespace

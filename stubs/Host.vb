@@ -9,7 +9,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class OO_00oOO
+    Public Class Host
         Public Shared ProjectPath, ApplicationPath As String
         Public Shared DataTables As Named(Of DataTable), Tables As Named(Of Table), Forms As Named(Of WinForm.Form)
         Public Shared Connections As Connections
@@ -116,10 +116,10 @@ Namespace Foxtable
         Public Class StatusBar
             Public Shared Property Message1 As String
                 Get
-                    Return OO_00oOO.Status.Text
+                    Return Host.Status.Text
                 End Get
                 Set(ByVal value As String)
-                    OO_00oOO.Status.Text = value
+                    Host.Status.Text = value
                 End Set
             End Property
         End Class
@@ -202,29 +202,29 @@ Namespace Foxtable
 
         Public Class Table
             Public Shared Sub ModifyProperty()
-                ShowTool("Table", New PropertyGrid With {.SelectedObject = OO_00oOO.Grid})
+                ShowTool("Table", New PropertyGrid With {.SelectedObject = Host.Grid})
             End Sub
             Public Shared Sub ModiStructure()
-                ShowTool("Structure", New DataGridView With {.DataSource = OO_00oOO.CurrentTable.DataTable.DataCols.Cast(Of DataColumn).Select(Function(c) New With {c.ColumnName, .DataType = c.DataType.Name}).ToList()})
+                ShowTool("Structure", New DataGridView With {.DataSource = Host.CurrentTable.DataTable.DataCols.Cast(Of DataColumn).Select(Function(c) New With {c.ColumnName, .DataType = c.DataType.Name}).ToList()})
             End Sub
             Public Shared Sub AddDataTable()
                 Dim name As Object = ""
-                If OO_00oOO.InputValue(name, "AddDataTable", "Name:") Then OO_00oOO.Add(New Foxtable.DataTable(name, New XElement("Table")))
+                If Host.InputValue(name, "AddDataTable", "Name:") Then Host.Add(New Foxtable.DataTable(name, New XElement("Table")))
             End Sub
             Public Shared Sub Rename()
-                Dim t = OO_00oOO.CurrentTable, name As Object = t.Name
-                If Not OO_00oOO.InputValue(name, "Rename", "Name:") Then Return
-                OO_00oOO.DataTables.Remove(t.DataTable)
-                OO_00oOO.Tables.Remove(t)
+                Dim t = Host.CurrentTable, name As Object = t.Name
+                If Not Host.InputValue(name, "Rename", "Name:") Then Return
+                Host.DataTables.Remove(t.DataTable)
+                Host.Tables.Remove(t)
                 t.DataTable.Inner.TableName = name
-                OO_00oOO.Add(t.DataTable)
-                OO_00oOO.MainTable = t
+                Host.Add(t.DataTable)
+                Host.MainTable = t
             End Sub
         End Class
 
         Public Class Column
             Public Shared Sub ModifyProperty()
-                ShowTool("Column", New PropertyGrid With {.SelectedObject = If(OO_00oOO.Grid.CurrentCell?.OwningColumn, OO_00oOO.Grid.Columns(0))})
+                ShowTool("Column", New PropertyGrid With {.SelectedObject = If(Host.Grid.CurrentCell?.OwningColumn, Host.Grid.Columns(0))})
             End Sub
         End Class
 
@@ -233,7 +233,7 @@ Namespace Foxtable
                 ShowTool("Command", New TextBox With {.Multiline = True})
             End Sub
             Public Shared Sub Compact()
-                For Each d In OO_00oOO.DataTables
+                For Each d In Host.DataTables
                     d.Write()
                 Next
             End Sub

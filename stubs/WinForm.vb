@@ -69,14 +69,14 @@ Namespace Foxtable.WinForm
                 Dim n = a.Name.LocalName
                 Dim ev = c.GetType().GetEvent(n), p = c.GetType().GetProperty(n)
                 If n = "Binding" AndAlso TypeOf c Is Table Then
-                    c.Table = OO_00oOO.Tables(a.Value)
+                    c.Table = Host.Tables(a.Value)
                 ElseIf n = "Binding" Then
                     ' The box shows the current row's value; an edit is written to the row at once.
-                    Dim b = a.Value.Split("."c), t = OO_00oOO.Tables(b(0))
+                    Dim b = a.Value.Split("."c), t = Host.Tables(b(0))
                     c.DataBindings.Add("Text", t.Binding, b(1), False, DataSourceUpdateMode.Never)
                     AddHandler CType(c, Control).TextChanged, Sub(s, x) If t.Current IsNot Nothing AndAlso t.Current(b(1)) & "" <> s.Text Then t.Current(b(1)) = s.Text
                 ElseIf ev IsNot Nothing Then
-                    ev.AddEventHandler(c, [Delegate].CreateDelegate(ev.EventHandlerType, New Hook(OO_00oOO.Code(a.Value), Me), GetType(Hook).GetMethod("Fire")))
+                    ev.AddEventHandler(c, [Delegate].CreateDelegate(ev.EventHandlerType, New Hook(Host.Code(a.Value), Me), GetType(Hook).GetMethod("Fire")))
                 ElseIf p IsNot Nothing AndAlso p.CanWrite Then
                     p.SetValue(c, TypeDescriptor.GetConverter(p.PropertyType).ConvertFromInvariantString(a.Value))
                 End If

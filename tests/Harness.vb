@@ -19,15 +19,15 @@ Public Class Harness
 
     ' Opens the project as the start does: the host window, then LiumaMain.
     Protected Function Start() As Foxtable.WinForm.Form
-        OO_00oOO.Open(Folder & "Liuma.xml", GetType(UserCode).Assembly)
-        OO_00oOO.Window.Show()
+        Host.Open(Folder & "Liuma.xml", GetType(UserCode).Assembly)
+        Host.Window.Show()
         Return Show("LiumaMain")
     End Function
 
     Protected Function Show(ByVal name As String) As Foxtable.WinForm.Form
-        OO_00oOO.Forms(name).Show()
+        Host.Forms(name).Show()
         Application.DoEvents()
-        Return OO_00oOO.Forms(name)
+        Return Host.Forms(name)
     End Function
 
     Protected Sub Click(ByVal form As Foxtable.WinForm.Form, ByVal name As String, Optional ByVal strip As String = "mnuStripLeft")
@@ -92,17 +92,17 @@ Public Class Harness
     ' A saved template on that data source, with two positions; returns its identify.
     Protected Function Template(ByVal name As String) As Integer
         DataBook()
-        Dim t = OO_00oOO.DataTables("Sys_TemplateParameters").AddNew()
+        Dim t = Host.DataTables("Sys_TemplateParameters").AddNew()
         t("LMName") = name
         t("DataSource") = ".\data.xls"
         t("DataSourceTable") = "B"
-        OO_00oOO.DataTables("Sys_TemplateParameters").Save()
+        Host.DataTables("Sys_TemplateParameters").Save()
         For Each f In {"姓名", "金额"}
-            Dim p = OO_00oOO.DataTables("Sys_CellPosition").AddNew()
+            Dim p = Host.DataTables("Sys_CellPosition").AddNew()
             p("LMIdentify") = t("_Identify")
             p("FieldName") = f
         Next
-        OO_00oOO.DataTables("Sys_CellPosition").Save()
+        Host.DataTables("Sys_CellPosition").Save()
         Return t("_Identify")
     End Function
 
@@ -112,7 +112,7 @@ Public Class Harness
         Template("甲")
         Click(Main, "mnuEditLiuma")
         Click(Main, "mnuReport")
-        Return OO_00oOO.Forms("CreateReports")
+        Return Host.Forms("CreateReports")
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -4,7 +4,7 @@ Public Class Jobs
     <Fact>
     Public Sub Job01_StartShowsMainFormWithTreeAndHiddenTabs()
         Dim Main = Start()
-        Assert.True(OO_00oOO.Window.Visible)
+        Assert.True(Host.Window.Visible)
         Assert.IsType(Of TreeView)(Main.Controls("TreeView1"))
         Assert.False(Main.Controls("TabControl1").ShowTabs)
         Assert.Equal(FlatStyle.Flat, Main.Controls("btnRefresh").FlatStyle)
@@ -15,7 +15,7 @@ Public Class Jobs
     Public Sub Job02_CreateStoresTemplateAndGivesItsIdentifyToPositions()
         Dim Main = Start()
         Click(Main, "mnuCreateLiuma")
-        Dim Edit = OO_00oOO.Forms("LiumaEdit")
+        Dim Edit = Host.Forms("LiumaEdit")
         Assert.Equal("新建...", Edit.Text)
         Edit.Controls("txtLMName").Text = "月报"
         Click(Edit, "btnTableAdd")
@@ -25,8 +25,8 @@ Public Class Jobs
         Assert.Equal("保存完毕.", Edit.Strips("stStatusBar").Items("lblInfo1").Text)
         Assert.Equal(1, Edit.Controls("tblPosition").Table.Rows.Count)
         Start()
-        Dim Id = OO_00oOO.DataTables("Sys_TemplateParameters").Find("LMName = '月报'")("_Identify")
-        Assert.Equal("姓名", OO_00oOO.DataTables("Sys_CellPosition").Find("LMIdentify = " & Id)("FieldName"))
+        Dim Id = Host.DataTables("Sys_TemplateParameters").Find("LMName = '月报'")("_Identify")
+        Assert.Equal("姓名", Host.DataTables("Sys_CellPosition").Find("LMIdentify = " & Id)("FieldName"))
     End Sub
 
     <Fact>
@@ -36,14 +36,14 @@ Public Class Jobs
         Dim Id = Template("乙")
         Main.Controls("tblTemplate").Table.Position = 1
         Click(Main, "mnuEditLiuma")
-        Dim Edit = OO_00oOO.Forms("LiumaEdit")
+        Dim Edit = Host.Forms("LiumaEdit")
         Assert.Equal(Id.ToString(), Edit.Controls("txtIdentify").Text)
         Assert.Equal(2, Edit.Controls("tblPosition").Table.Rows.Count)
         Edit.Controls("txtLMName").Text = "丙"
         Click(Edit, "mnuSaveLiuma")
         Start()
-        Assert.Equal("丙", OO_00oOO.DataTables("Sys_TemplateParameters").Find("_Identify = " & Id)("LMName"))
-        Assert.Equal(4, OO_00oOO.DataTables("Sys_CellPosition").Select("").Count)
+        Assert.Equal("丙", Host.DataTables("Sys_TemplateParameters").Find("_Identify = " & Id)("LMName"))
+        Assert.Equal(4, Host.DataTables("Sys_CellPosition").Select("").Count)
     End Sub
 
     <Fact>
@@ -56,8 +56,8 @@ Public Class Jobs
         Answer("Yes")
         Click(Main, "mnuDeleteLiuma")
         Start()
-        Assert.Empty(OO_00oOO.DataTables("Sys_TemplateParameters").Select(""))
-        Assert.Empty(OO_00oOO.DataTables("Sys_CellPosition").Select(""))
+        Assert.Empty(Host.DataTables("Sys_TemplateParameters").Select(""))
+        Assert.Empty(Host.DataTables("Sys_CellPosition").Select(""))
     End Sub
 
     <Fact>
@@ -67,8 +67,8 @@ Public Class Jobs
         Click(Main, "mnuReport")
         Assert.Equal("请先在列表中选择要生成的【流马】(数据记录).", RibbonMenu.StatusBar.Message1)
         Click(Main, "mnuEditLiuma")
-        Click(OO_00oOO.Forms("LiumaEdit"), "mnuReport")
-        Dim Report = OO_00oOO.Forms("CreateReports")
+        Click(Host.Forms("LiumaEdit"), "mnuReport")
+        Dim Report = Host.Forms("CreateReports")
         Dim Rows As List(Of Foxtable.Row) = Report.Controls("tblData").Table.Rows
         Assert.Equal("李四", Rows(1)("姓名"))
         Report.Controls("chklstSelectQuest").Checked = True
@@ -90,10 +90,10 @@ Public Class Jobs
         Click(Main, "mnuExport")
         Answer("Open|" & Folder & "out.xls")
         Click(Main, "mnuImport")
-        Dim Copy = OO_00oOO.DataTables("Sys_TemplateParameters").Find("_Identify = 2")
+        Dim Copy = Host.DataTables("Sys_TemplateParameters").Find("_Identify = 2")
         Assert.Equal("甲", Copy("LMName"))
         Assert.Equal("B", Copy("DataSourceTable"))
-        Assert.Equal(2, OO_00oOO.DataTables("Sys_CellPosition").Select("LMIdentify = 2 And FieldName In ('姓名', '金额')").Count)
+        Assert.Equal(2, Host.DataTables("Sys_CellPosition").Select("LMIdentify = 2 And FieldName In ('姓名', '金额')").Count)
     End Sub
 
     <Fact>
@@ -108,14 +108,14 @@ Public Class Jobs
         Assert.Equal("优化完成.", RibbonMenu.StatusBar.Message1)
         Assert.True(File.Exists(Folder & "Data/sys_Paramters.xml"))
         Start()
-        Assert.Empty(OO_00oOO.DataTables("Sys_CellPosition").Select(""))
+        Assert.Empty(Host.DataTables("Sys_CellPosition").Select(""))
     End Sub
 
     <Fact>
     Public Sub Job08_RefreshFillsTheTreeAndReloadsTheList()
         Dim Main = Start()
         Template("甲")
-        OO_00oOO.DataTables("Sys_TemplateParameters").AddNew()
+        Host.DataTables("Sys_TemplateParameters").AddNew()
         Click(Main, "btnRefresh")
         Assert.Equal("甲", Main.Controls("TreeView1").Nodes(0).Text)
         Assert.Equal(1, Main.Controls("tblTemplate").Table.Rows.Count)
@@ -125,7 +125,7 @@ Public Class Jobs
     Public Sub Job09_SettingsTakeFoldersAndTheTemplateFile()
         Dim Main = Start()
         Click(Main, "mnuSetting")
-        Dim Setting = OO_00oOO.Forms("Setting")
+        Dim Setting = Host.Forms("Setting")
         File.WriteAllText(Folder & "t.mdb", "")
         Answer("OK", "OK", "Open|" & Folder & "t.mdb")
         Click(Setting, "btnOpenPathReport")
@@ -148,7 +148,7 @@ Public Class Jobs
         Assert.Equal("https://www.vendor.example/download/download4.html" & vbLf & "https://www.vendor.example" & vbLf, Opened())
         Dim Link = Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "/流马.lnk"
         Click(Main, "btnShortcut")
-        Assert.Contains("TargetPath=" & OO_00oOO.ApplicationPath & "Liuma.exe", File.ReadAllText(Link))
+        Assert.Contains("TargetPath=" & Host.ApplicationPath & "Liuma.exe", File.ReadAllText(Link))
         File.Delete(Link)
     End Sub
 
@@ -158,8 +158,8 @@ Public Class Jobs
         Main.Controls("MainTree").SplitterDistance = 250
         Main.Controls("HideLeft").SplitterDistance = 90
         Start()
-        Assert.Equal("250", OO_00oOO.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_center'")("pa_value"))
-        Assert.Equal("90", OO_00oOO.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_left'")("pa_value"))
+        Assert.Equal("250", Host.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_center'")("pa_value"))
+        Assert.Equal("90", Host.DataTables("sys_Paramters").Find("pa_type = 'SplitterDistance_main_left'")("pa_value"))
     End Sub
 
     <Fact>
@@ -169,17 +169,17 @@ Public Class Jobs
         Click(Main, "mnuAbout")
         Click(Main, "btnEncodeShowSystable")
         Click(Main, "btnDevOpen")
-        Dim Dev = OO_00oOO.Forms("Dev")
+        Dim Dev = Host.Forms("Dev")
         Assert.Equal("Sys_TemplateParameters", Dev.Controls("ComboBox1").Text)
         Click(Dev, "btnOpenPositions")
-        Assert.Equal("Sys_CellPosition", OO_00oOO.MainTable.Name)
+        Assert.Equal("Sys_CellPosition", Host.MainTable.Name)
         Click(Dev, "btnHideQAT")
-        Assert.False(OO_00oOO.QAT.Visible Or OO_00oOO.TableCaptionVisible)
+        Assert.False(Host.QAT.Visible Or Host.TableCaptionVisible)
         Answer("OK|新表", "OK|改名", "OK")
         For Each b In {"btnAddTable", "btnRename", "Button1", "btnAppearance", "btnStructure", "btnFieldTypeModify", "btnConsole"}
             Click(Dev, b)
         Next
-        Assert.True(OO_00oOO.Tables.Contains("新表") And OO_00oOO.Tables.Contains("改名"))
+        Assert.True(Host.Tables.Contains("新表") And Host.Tables.Contains("改名"))
         Assert.Equal({"Table", "Structure", "Column", "Command"}, Application.OpenForms.Cast(Of Form).Select(Function(f) f.Text).Skip(2).ToArray())
         Assert.Null(Dev.Window)
     End Sub
@@ -229,7 +229,7 @@ Public Class Jobs
         Dim Edit = Show("LiumaEdit")
         Dim Sheets As String = "", Preview As Integer
         Answer(New Action(Of Form)(Sub(f)
-                                       Dim Dlg = OO_00oOO.Forms("DataSource")
+                                       Dim Dlg = Host.Forms("DataSource")
                                        Click(Dlg, "cmbInputFile")
                                        Dim Box As ComboBox = Dlg.Controls("ComboBox1")
                                        Sheets = String.Join("|", Box.Items.Cast(Of String))
@@ -241,7 +241,7 @@ Public Class Jobs
         Click(Edit, "btnDataSource")
         Assert.Equal("B|A", Sheets)
         Assert.Equal(2, Preview)
-        Assert.Equal("[.\data.xls]B", OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value"))
+        Assert.Equal("[.\data.xls]B", Host.Vars.Var("Var_CellButton_DataSource_Value"))
         Assert.Equal("姓名|金额", Edit.Controls("tblPosition").Table.Cols("FieldName").ComboList)
     End Sub
 
@@ -283,9 +283,9 @@ Public Class Rules
     <Fact>
     Public Sub GetAppPathTurnsProjectPathsRelativeAndBack()
         Start()
-        Dim AppPath = Function(p, mode) OO_00oOO.Functions.Execute("getAppPath", {p, mode})
-        Assert.Equal(".\d\a.xls", AppPath(OO_00oOO.ProjectPath & "d\a.xls", 0))
-        Assert.Equal(OO_00oOO.ProjectPath & "d\a.xls", AppPath(".\d\a.xls", 1))
+        Dim AppPath = Function(p, mode) Host.Functions.Execute("getAppPath", {p, mode})
+        Assert.Equal(".\d\a.xls", AppPath(Host.ProjectPath & "d\a.xls", 0))
+        Assert.Equal(Host.ProjectPath & "d\a.xls", AppPath(".\d\a.xls", 1))
         Assert.Equal("/elsewhere/a.xls", AppPath("/elsewhere/a.xls", 0))
         Assert.Equal("B", AppPath("B", 1))
     End Sub
@@ -294,15 +294,15 @@ Public Class Rules
     Public Sub CommandsRefuseWithoutASavedTemplate()
         Dim Main = Start()
         For Each m In {"mnuEditLiuma", "mnuDeleteLiuma", "mnuExport", "mnuReport"}
-            OO_00oOO.Vars.Var("LM_Current_Identify") = 1
+            Host.Vars.Var("LM_Current_Identify") = 1
             RibbonMenu.StatusBar.Message1 = ""
             Click(Main, m)
             Assert.Equal("无记录或出错,无法操作.", RibbonMenu.StatusBar.Message1)
         Next
         Click(Main, "mnuCreateLiuma")
         Answer("OK")
-        Click(OO_00oOO.Forms("LiumaEdit"), "mnuReport")
-        Assert.Null(OO_00oOO.Forms("CreateReports").Window)
+        Click(Host.Forms("LiumaEdit"), "mnuReport")
+        Assert.Null(Host.Forms("CreateReports").Window)
     End Sub
 
     <Fact>
@@ -314,7 +314,7 @@ Public Class Rules
         Click(Main, "mnuImport")
         Click(Main, "mnuExport")
         Microsoft.Office.Interop.PowerPoint.Application.Installed = True
-        Assert.Single(OO_00oOO.DataTables("Sys_TemplateParameters").Select(""))
+        Assert.Single(Host.DataTables("Sys_TemplateParameters").Select(""))
     End Sub
 
     <Fact>
@@ -333,6 +333,6 @@ Public Class Rules
         Click(Dlg, "cmbInputFileExcel")
         Assert.True(Dlg.Controls("chkCsv").Visible)
         Click(Dlg, "btnOk")
-        Assert.Equal(".\t.csv", OO_00oOO.Vars.Var("Var_CellButton_DataSource_Value"))
+        Assert.Equal(".\t.csv", Host.Vars.Var("Var_CellButton_DataSource_Value"))
     End Sub
 End Class
