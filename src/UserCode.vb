@@ -109,7 +109,7 @@ Public Module UserCode
         e.Form.Close()
     End Sub
 
-    Public Sub 按钮_下一步_Click(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub btnPrev_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim tabCreate As Foxtable.WinForm.TabControl
         Dim btnNext,btnPrev as Foxtable.WinForm.Button
         tabCreate = e.Form.Controls("TabControl1")  
@@ -777,7 +777,7 @@ Public Module UserCode
         End If
     End Sub
 
-    Public Sub Sub1_Click(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub btnNext_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim MainTabs as Foxtable.WinForm.TabControl
         MainTabs = e.Form.Controls("TabControl1") 
         Dim btnNext,btnPrev as Foxtable.WinForm.Button
