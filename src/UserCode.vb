@@ -111,10 +111,9 @@ Public Module UserCode
 
     Public Sub btnPrev_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim tabCreate As Foxtable.WinForm.TabControl
-        Dim btnNext,btnPrev as Foxtable.WinForm.Button
+        Dim btnPrev as Foxtable.WinForm.Button
         tabCreate = e.Form.Controls("TabControl1")  
         btnPrev = e.Form.Controls("btnPrev")
-        btnNext=e.Form.Controls("btnNext")
         Select tabCreate.SelectedIndex
             Case 1
                 tabCreate.SelectedIndex =0
@@ -778,17 +777,16 @@ Public Module UserCode
     End Sub
 
     Public Sub btnNext_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim MainTabs as Foxtable.WinForm.TabControl
-        MainTabs = e.Form.Controls("TabControl1") 
-        Dim btnNext,btnPrev as Foxtable.WinForm.Button
+        Dim tabCreate as Foxtable.WinForm.TabControl
+        tabCreate = e.Form.Controls("TabControl1") 
+        Dim btnPrev as Foxtable.WinForm.Button
         btnPrev = e.Form.Controls("btnPrev")
-        btnNext=e.Form.Controls("btnNext")
-        Select MainTabs.SelectedIndex
+        Select tabCreate.SelectedIndex
             Case 0
-                MainTabs.SelectedIndex =1
+                tabCreate.SelectedIndex =1
                 btnPrev.Enabled =True
             Case 1
-                MainTabs.SelectedIndex =2
+                tabCreate.SelectedIndex =2
         End Select
     End Sub
 
