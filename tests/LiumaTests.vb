@@ -1,8 +1,8 @@
-Public Class Jobs
+Public Class LiumaTests
     Inherits Harness
 
     <Fact>
-    Public Sub Job01_StartShowsMainFormWithTreeAndHiddenTabs()
+    Public Sub StartShowsMainFormWithTreeAndHiddenTabs()
         Dim Main = Start()
         Assert.True(Host.Window.Visible)
         Assert.IsType(Of TreeView)(Main.Controls("TreeView1"))
@@ -12,7 +12,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job02_CreateStoresTemplateAndGivesItsIdentifyToPositions()
+    Public Sub CreateStoresTemplateAndGivesItsIdentifyToPositions()
         Dim Main = Start()
         Click(Main, "mnuCreateLiuma")
         Dim Edit = Host.Forms("LiumaEdit")
@@ -30,7 +30,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job03_EditShowsTheChosenTemplateWithOnlyItsPositions()
+    Public Sub EditShowsTheChosenTemplateWithOnlyItsPositions()
         Dim Main = Start()
         Template("甲")
         Dim Id = Template("乙")
@@ -47,7 +47,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job04_DeleteAfterConfirmationWithItsPositions()
+    Public Sub DeleteAfterConfirmationWithItsPositions()
         Dim Main = Start()
         Template("甲")
         Answer("No")
@@ -61,7 +61,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job05_ReportsShowTheDataWithChecksAndPages()
+    Public Sub ReportsShowTheDataWithChecksAndPages()
         Dim Main = Start()
         Template("甲")
         Click(Main, "mnuReport")
@@ -83,7 +83,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job06_ExportedTemplateImportsAsANewOne()
+    Public Sub ExportedTemplateImportsAsANewOne()
         Dim Main = Start()
         Template("甲")
         Answer("Save|" & Folder & "out.xls")
@@ -97,7 +97,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job07_InitialiseEmptiesBothTablesAndCompactWritesTheStore()
+    Public Sub InitialiseEmptiesBothTablesAndCompactWritesTheStore()
         Dim Main = Start()
         Template("甲")
         Answer("Yes")
@@ -112,7 +112,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job08_RefreshFillsTheTreeAndReloadsTheList()
+    Public Sub RefreshFillsTheTreeAndReloadsTheList()
         Dim Main = Start()
         Template("甲")
         Host.DataTables("Sys_TemplateParameters").AddNew()
@@ -122,7 +122,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job09_SettingsTakeFoldersAndTheTemplateFile()
+    Public Sub SettingsTakeFoldersAndTheTemplateFile()
         Dim Main = Start()
         Click(Main, "mnuSetting")
         Dim Setting = Host.Forms("Setting")
@@ -137,7 +137,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job10_AboutVersionWebsiteAndShortcut()
+    Public Sub AboutVersionWebsiteAndShortcut()
         Dim Main = Start()
         Click(Main, "mnuAbout")
         Assert.Equal(3, Main.Controls("TabControl1").SelectedIndex)
@@ -153,7 +153,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job11_SplitterPositionsAreStored()
+    Public Sub SplitterPositionsAreStored()
         Dim Main = Start()
         Main.Controls("MainTree").SplitterDistance = 250
         Main.Controls("HideLeft").SplitterDistance = 90
@@ -163,7 +163,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job12_DeveloperToolsAndHostCommands()
+    Public Sub DeveloperToolsAndHostCommands()
         Dim Main = Start()
         Template("甲")
         Click(Main, "mnuAbout")
@@ -185,7 +185,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job13_PositionRowsAddInsertCopyDelete()
+    Public Sub PositionRowsAddInsertCopyDelete()
         Start()
         Dim Edit = Show("LiumaEdit")
         Dim T As Foxtable.Table = Edit.Controls("tblPosition").Table
@@ -206,7 +206,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job14_TemplateAndDataSourceFilesChosenAndOpened()
+    Public Sub TemplateAndDataSourceFilesChosenAndOpened()
         Start()
         DataBook()
         Dim Edit = Show("LiumaEdit")
@@ -223,7 +223,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job15_DataSourceDialogListsSheetsPreviewsAndGivesFields()
+    Public Sub DataSourceDialogListsSheetsPreviewsAndGivesFields()
         Start()
         DataBook()
         Dim Edit = Show("LiumaEdit")
@@ -246,7 +246,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job16_ReportOptions()
+    Public Sub ReportOptions()
         Dim Report = Reports()
         Dim Status = Report.Strips("stStatusBar").Items("lblInfo1")
         Report.Controls("cboxModel").SelectedIndex = 1
@@ -264,7 +264,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job17_PowerPointTestAddsATitleSlideOnA16To9Page()
+    Public Sub PowerPointTestAddsATitleSlideOnA16To9Page()
         Dim Report = Reports()
         Dim Out As New StringWriter, Old = Console.Out
         Console.SetOut(Out)
